@@ -8,6 +8,8 @@ Public Class BorderFormatter
     Private colList As New List(Of colText)
     Public Property targetContainer As New Border
     Private Sub UserControl_Loaded(sender As Object, e As RoutedEventArgs)
+        ' A tab's content loads again on every return to it, so the list is built anew each time.
+        colList = New List(Of colText)
 
         For Each c In propInfoList
             ' Transparent is meant to be left out of the list and reached only through the dotted

@@ -27,6 +27,8 @@ Public Class ContainerFormatter
     ''' </summary>
     Public Property targetContainer As New Border
     Private Sub UserControl_Loaded(sender As Object, e As RoutedEventArgs)
+        ' A tab's content loads again on every return to it, so the list is built anew each time.
+        colList = New List(Of colText)
 
         For Each prop As PropertyInfo In propInfoList
             If Not prop.Name Is "Transparent" Then

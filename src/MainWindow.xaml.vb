@@ -439,6 +439,8 @@ bc.ConvertFromString("White")
         borderFormat.targetContainer = main_editor_border
         BorderAdjuster.targetContainer = main_editor_border
         BackgroundImageHandler.targetContainer = main_editor_border
+        ' A selection change in any text container sets B, I and U from the selected text.
+        InsertControls.TextContainer.TextWeightModifier = FontStyleEditorMain
         orientation_scroll.Content = flow
         ' The start box is wired the same way addInformationBox wires later ones, then marked
         ' selected. AllBoxes(0) pairs with Children(0) because this is the first box.

@@ -32,6 +32,8 @@ Public Class FontColorPainter
     End Class
     Property targetContainer As InsertControls.TextContainer = New InsertControls.TextContainer
     Private Sub UserControl_Loaded(sender As Object, e As RoutedEventArgs)
+        ' A tab's content loads again on every return to it, so the list is built anew each time.
+        colList = New List(Of colText)
         For Each info In propInfoList
             If Not info.Name Is "Transparent" Then
                 Dim ct As colText = New colText

@@ -27,6 +27,8 @@ Public Class FontHighlight
     End Class
     Property targetContainer As InsertControls.TextContainer = New InsertControls.TextContainer
     Private Sub UserControl_Loaded(sender As Object, e As RoutedEventArgs)
+        ' A tab's content loads again on every return to it, so the list is built anew each time.
+        colList = New List(Of colText)
         For Each info In propInfoList
             If Not info.Name Is "Transparent" Then
                 Dim ct As colText = New colText
@@ -77,7 +79,7 @@ Public Class FontHighlight
             Try
                 targetContainer.my_rtb_child.Selection.ApplyPropertyValue(TextElement.BackgroundProperty, converter.ConvertFromString(colList(targetFontHighlighter.SelectedIndex).ColName1.ToString))
             Catch
-                targetContainer.my_rtb_child.Selection.ApplyPropertyValue(TextElement.BackgroundProperty, System.Drawing.Brushes.Transparent)
+                targetContainer.my_rtb_child.Selection.ApplyPropertyValue(TextElement.BackgroundProperty, System.Windows.Media.Brushes.Transparent)
             End Try
         End If
     End Sub
