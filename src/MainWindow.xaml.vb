@@ -1265,15 +1265,34 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         End If
     End Sub
 
+    ''' <summary>
+    ''' Pastes as pasteBox does, then moves the new last entry of both lists to just after the
+    ''' selected box.
+    ''' </summary>
     Public Sub insertPasteBox()
-
+        Dim count As Integer = flow.Children.Count
+        pasteBox(Nothing, Nothing)
+        If flow.Children.Count > count Then
+            Dim index As Integer = flow.Children.IndexOf(flow.mySelectedPanel) + 1
+            Dim pastedPanel As UIElement = flow.Children(count)
+            Dim pastedBox As Boxes = flow.AllBoxes(count)
+            flow.Children.RemoveAt(count)
+            flow.AllBoxes.RemoveAt(count)
+            flow.Children.Insert(index, pastedPanel)
+            flow.AllBoxes.Insert(index, pastedBox)
+            flow.setBoxNumber()
+        End If
     End Sub
     Public Sub insertBox()
 
     End Sub
 
+    ''' <summary>
+    ''' Opens the Format tab with the page itself as the target, as a press on the page does.
+    ''' </summary>
     Public Sub formatBox()
-
+        main_control_group.SelectedIndex = 1
+        Main_editor_border_MouseDown(main_editor_border, Nothing)
     End Sub
 
     ''' <summary>
@@ -2137,7 +2156,7 @@ if (window.innerWidth < 337){
     End Sub
 
     Private Sub Button_Click_10(sender As Object, e As RoutedEventArgs)
-
+        formatBox()
     End Sub
 
     Private Sub Button_Click_11(sender As Object, e As RoutedEventArgs)
@@ -2145,7 +2164,8 @@ if (window.innerWidth < 337){
     End Sub
 
     Private Sub Button_Click_12(sender As Object, e As RoutedEventArgs)
-        flow.createFrontEndMultipleChoice()
+        QuestionTypeSelector.SelectedIndex = 1
+        addQuestionBox()
     End Sub
 
     Private Sub Button_Click_13(sender As Object, e As RoutedEventArgs)
