@@ -1705,7 +1705,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' <summary>
     ''' Called from the idle timer thread, so the work is marshalled to the UI thread. If the
     ''' selected thumbnail is not a TinyInfo, ITarget is Nothing and the swallowed exception means
-    ''' no refresh happens.
+    ''' no refresh happens. Open previews are refreshed after the thumbnail.
     ''' </summary>
     Public Sub updateTarget()
         Dispatcher.Invoke(Sub()
@@ -1716,6 +1716,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
                                   Dim ibox As New InformationBox
                                   ITarget.myShrinkChild.update(SaveInfoBoxProgress(ibox))
+                                  updateMobile()
 
                               Catch ex As Exception
 
@@ -1763,7 +1764,8 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         End While
 
     End Sub
-    Dim timerHandler As New Thread(AddressOf addtime)
+    ' A background thread, so the endless loop ends with the program.
+    Dim timerHandler As New Thread(AddressOf addtime) With {.IsBackground = True}
     Dim timing = 0
     Private Sub Main_editor_border_PreviewMouseUp(sender As Object, e As MouseButtonEventArgs)
 
@@ -1825,6 +1827,8 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         MyView.mypath = fullpath
         MyView.updatePage(fullpath.ToString)
         mobileList.Add(MyView)
+        ' A closed preview leaves the list, so updateMobile reaches only open ones.
+        AddHandler MyView.Closed, Sub() mobileList.Remove(MyView)
 
 
     End Sub
