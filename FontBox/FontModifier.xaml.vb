@@ -16,14 +16,17 @@ Public Class FontModifier
         fontSizeBox.ItemsSource = New Double() {8, 9, 10, 11, 12, 14, 16, 18, 20, 24, 28, 36, 48, 72}
     End Sub
     Private Sub FontFamilyBox_DropDownClosed(sender As Object, e As EventArgs)
-        Try
-            DirectCast(targetContainer.Child, RichTextBox).Selection.ApplyPropertyValue(TextElement.FontFamilyProperty, fontFamilyBox.SelectedItem)
-        Catch
-        End Try
+        applyToSelection(TextElement.FontFamilyProperty, fontFamilyBox.SelectedItem)
     End Sub
     Private Sub FontSizeBox_DropDownClosed(sender As Object, e As EventArgs)
+        applyToSelection(TextElement.FontSizeProperty, fontSizeBox.SelectedItem)
+    End Sub
+    ''' <summary>
+    ''' With no target or nothing picked the selection stays as it is.
+    ''' </summary>
+    Private Sub applyToSelection(textProperty As DependencyProperty, value As Object)
         Try
-            DirectCast(targetContainer.Child, RichTextBox).Selection.ApplyPropertyValue(TextElement.FontSizeProperty, fontSizeBox.SelectedItem)
+            DirectCast(targetContainer.Child, RichTextBox).Selection.ApplyPropertyValue(textProperty, value)
         Catch
         End Try
     End Sub
