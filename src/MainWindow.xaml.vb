@@ -1784,7 +1784,6 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' runs again.
     ''' </summary>
     Public Sub updateMobile()
-        createBoxView()
         Dim savedFolderFrontEnd = Path.Combine("Frontend", folderProcess)
         Dim resourceFolderFrontEnd = Path.Combine(savedFolderFrontEnd, "views")
 
@@ -1792,6 +1791,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
             'recreate the boxview and inforator
             'create the page here
+            createBoxView()
 
             Dim fullpath As String = Path.GetFullPath(resourceFolderFrontEnd)
 
