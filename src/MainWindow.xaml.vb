@@ -1481,58 +1481,11 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     End Sub
 
     ''' <summary>
-    ''' The order here matters. First find the clicked kind, then save the canvas into the box that
-    ''' is still selected, then switch selected_box to the clicked box, move the highlight, and
-    ''' finally load. Saving after the switch would write the old canvas into the new slot. A sender
-    ''' of no known kind loads as an information box.
+    ''' Stores the page or question editor in view into the selected box. loadCanvas calls it on a
+    ''' switch; Save Structure, Save and Total View call it so they read the edits in view.
     ''' </summary>
-    Private Sub loadCanvas(ByVal sender As Object, ByVal e As MouseEventArgs)
-        Dim myTotal = 0
-        Try
-            Dim infoTarget As TinyBoxes.TinyInfo = TryCast(sender, TinyBoxes.TinyInfo)
-            If Not infoTarget Is Nothing Then
-                myTotal = 0
-            End If
-        Catch ex As Exception
-
-        End Try
-        Try
-            Dim qTarget As TinyBoxes.tiny_true_or_false = TryCast(sender, TinyBoxes.tiny_true_or_false)
-            If Not qTarget Is Nothing Then
-                myTotal = 1
-            End If
-        Catch ex As Exception
-
-        End Try
-        Try
-
-            Dim mcTarget As TinyBoxes.tiny_multiple_choice = TryCast(sender, TinyBoxes.tiny_multiple_choice)
-            If Not mcTarget Is Nothing Then
-                myTotal = 2
-            End If
-        Catch ex As Exception
-
-        End Try
-        Try
-
-            Dim mrTarget As TinyBoxes.tiny_multiple_response = TryCast(sender, TinyBoxes.tiny_multiple_response)
-            If Not mrTarget Is Nothing Then
-                myTotal = 3
-            End If
-        Catch ex As Exception
-
-        End Try
-        Try
-
-
-            Dim iaTarget As TinyBoxes.tiny_input_answer = TryCast(sender, TinyBoxes.tiny_input_answer)
-            If Not iaTarget Is Nothing Then
-                myTotal = 4
-            End If
-        Catch ex As Exception
-
-        End Try
-
+    Private Sub saveSelectedBox()
+        Dim savedIndex As Integer = flow.AllBoxes.IndexOf(flow.selected_box)
         ' The kind of the previous box decides how the canvas is saved. A question editor's value
         ' replaces its slot. An information box is replaced by a new object built from the canvas,
         ' so the stored object changes on every switch.
@@ -1587,6 +1540,64 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
             flow.saveInfoBox(targetInformationBox)
 
         End If
+        ' A save replaces the entry, so selected_box moves to the new one.
+        If savedIndex >= 0 Then flow.selected_box = flow.AllBoxes(savedIndex)
+    End Sub
+
+    ''' <summary>
+    ''' The order here matters. First find the clicked kind, then save the canvas into the box that
+    ''' is still selected, then switch selected_box to the clicked box, move the highlight, and
+    ''' finally load. Saving after the switch would write the old canvas into the new slot. A sender
+    ''' of no known kind loads as an information box.
+    ''' </summary>
+    Private Sub loadCanvas(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim myTotal = 0
+        Try
+            Dim infoTarget As TinyBoxes.TinyInfo = TryCast(sender, TinyBoxes.TinyInfo)
+            If Not infoTarget Is Nothing Then
+                myTotal = 0
+            End If
+        Catch ex As Exception
+
+        End Try
+        Try
+            Dim qTarget As TinyBoxes.tiny_true_or_false = TryCast(sender, TinyBoxes.tiny_true_or_false)
+            If Not qTarget Is Nothing Then
+                myTotal = 1
+            End If
+        Catch ex As Exception
+
+        End Try
+        Try
+
+            Dim mcTarget As TinyBoxes.tiny_multiple_choice = TryCast(sender, TinyBoxes.tiny_multiple_choice)
+            If Not mcTarget Is Nothing Then
+                myTotal = 2
+            End If
+        Catch ex As Exception
+
+        End Try
+        Try
+
+            Dim mrTarget As TinyBoxes.tiny_multiple_response = TryCast(sender, TinyBoxes.tiny_multiple_response)
+            If Not mrTarget Is Nothing Then
+                myTotal = 3
+            End If
+        Catch ex As Exception
+
+        End Try
+        Try
+
+
+            Dim iaTarget As TinyBoxes.tiny_input_answer = TryCast(sender, TinyBoxes.tiny_input_answer)
+            If Not iaTarget Is Nothing Then
+                myTotal = 4
+            End If
+        Catch ex As Exception
+
+        End Try
+
+        saveSelectedBox()
 
         'save the prev Main information box
         'extract the target type
@@ -2008,8 +2019,8 @@ if (window.innerWidth < 337){
 </head><body>"
         Dim newdiv As HTMLConverter.boxTranslator.informationBoxToHTML
         newdiv = New HTMLConverter.boxTranslator.informationBoxToHTML
-        ' Built from AllBoxes, so canvas edits appear only after they were saved by switching
-        ' boxes. Question boxes are left out.
+        ' Built from AllBoxes once the box in view is stored into it. Question boxes are left out.
+        saveSelectedBox()
         For Each i As Boxes In flow.AllBoxes
             Dim newInfo As InformationBox = TryCast(i, InformationBox)
 
@@ -2029,10 +2040,11 @@ if (window.innerWidth < 337){
     End Sub
 
     ''' <summary>
-    ''' Only information boxes are written; question boxes add nothing. The converter output is
-    ''' joined as a fragment and parsed by InnerXml, which throws if it is not well-formed.
+    ''' The box in view is stored first. Each box is written by its kind's converter. The converter
+    ''' output is joined as a fragment and parsed by InnerXml, which throws if it is not well-formed.
     ''' </summary>
     Public Sub createStructureXml()
+        saveSelectedBox()
         Dim savedFolder = Path.Combine("Backend", folderProcess)
         Dim strucPath = Path.Combine(savedFolder, "structure/Structure.xml")
         Dim myjs = "<?xml version=""1.0"" encoding=""utf-16""?><Assessment></Assessment>"
@@ -2082,17 +2094,26 @@ if (window.innerWidth < 337){
             Catch ex As Exception
 
             End Try
+            Dim newconverter As New XMLConverter
             If typeValidate = 0 Then
-                Dim newconverter As New XMLConverter
 
                 totality = totality + newconverter.convertInformationBoxToXML(i, False)
+            ElseIf typeValidate = 1 Then
+                totality = totality + newconverter.convertTrueOrFalseToXML(i, False)
+            ElseIf typeValidate = 2 Then
+                totality = totality + newconverter.convertMultipleChoiceToXML(i, False)
+            ElseIf typeValidate = 3 Then
+                totality = totality + newconverter.convertMultipleResponseToXML(i, False)
+            ElseIf typeValidate = 4 Then
+                totality = totality + newconverter.convertInputAnswerToXML(i, False)
             End If
 
 
         Next
         xmlTotal.DocumentElement.InnerXml = totality
         myjs = xmlTotal.OuterXml
-        WriteAllText(strucPath, myjs)
+        ' Written in the UTF-16 that the declaration names, so XML readers take it.
+        WriteAllText(strucPath, myjs, System.Text.Encoding.Unicode)
     End Sub
     ''' <summary>
     ''' True only for a DrawingBrush that has a drawing, such as the checker border; any other
