@@ -593,19 +593,8 @@ bc.ConvertFromString("White")
                 imageOBJ.Height = 40
                 imageOBJ.Background = Brushes.Transparent
                 Dim finalImage As New ImageBrush
-                Dim filebytes As Byte() = File.ReadAllBytes(imageSelector.FileName)
                 Dim currentFile As New FileInfo(imageSelector.FileName)
-                ' The picture is copied into the resources folder so the zipped quiz carries it. A
-                ' file with the same name is overwritten, and if the write fails, the copy already
-                ' there is used.
-                Dim savedFolder = Path.Combine(Path.Combine("Backend", folderProcess), "resources")
-                Dim savePath = Path.Combine(savedFolder, imageSelector.SafeFileName)
-                Try
-                    File.WriteAllBytes(savePath, filebytes)
-                Catch ex As Exception
-                    'dont save the file again
-                End Try
-                Dim inMemoryImage As New System.Windows.Media.Imaging.BitmapImage(New Uri(savePath, UriKind.Relative))
+                Dim inMemoryImage = loadResourceImage(imageSelector.FileName)
                 finalImage.ImageSource = inMemoryImage
                 finalImage.Stretch = Stretch.Fill
                 imageOBJ.Background = finalImage
@@ -621,6 +610,23 @@ bc.ConvertFromString("White")
 
     End Sub
 
+
+    ''' <summary>
+    ''' The picture is copied into the resources folder so the zipped quiz carries it, and loaded
+    ''' through that relative path. A file with the same name is overwritten, and if the write
+    ''' fails, the copy already there is used.
+    ''' </summary>
+    Public Function loadResourceImage(ByVal fileName As String) As System.Windows.Media.Imaging.BitmapImage
+        Dim filebytes As Byte() = File.ReadAllBytes(fileName)
+        Dim savedFolder = Path.Combine(Path.Combine("Backend", folderProcess), "resources")
+        Dim savePath = Path.Combine(savedFolder, Path.GetFileName(fileName))
+        Try
+            File.WriteAllBytes(savePath, filebytes)
+        Catch ex As Exception
+            'dont save the file again
+        End Try
+        Return New System.Windows.Media.Imaging.BitmapImage(New Uri(savePath, UriKind.Relative))
+    End Function
 
     Private Sub setBoxTypeInformation(sender As Object, e As MouseEventArgs)
         selected_box_type = "Information_Box"
@@ -1041,7 +1047,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
             Dim imageCheckResult As System.Windows.Forms.DialogResult = imageSelector.ShowDialog
             If imageCheckResult = Forms.DialogResult.OK Then
                 Dim finalImage As New ImageBrush
-                Dim inMemoryImage As New System.Windows.Media.Imaging.BitmapImage(New Uri(imageSelector.FileName))
+                Dim inMemoryImage = loadResourceImage(imageSelector.FileName)
                 finalImage.ImageSource = inMemoryImage
                 finalImage.Stretch = Stretch.Fill
                 targetBorder.Background = finalImage
