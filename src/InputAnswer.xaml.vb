@@ -88,6 +88,7 @@ Public Class InputAnswer
             ' 1.
             err_catch_point = Integer.Parse(input.Text)
             point = err_catch_point
+            errorlabel.Visibility = Visibility.Hidden
         Catch ex As Exception
             errorlabel.Visibility = Visibility.Visible
             errorlabel.Content = "Please enter a valid integer"

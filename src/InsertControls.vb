@@ -659,6 +659,8 @@ Public Class InsertControls
         ''' </summary>
         Sub New()
             zIndex = 0
+            ' Focusable, so a pressed frame takes the arrow keys.
+            Focusable = True
             Try
 
                 BorderThickness = New Thickness(1)
@@ -700,6 +702,7 @@ Public Class InsertControls
         Protected Overrides Sub OnPreviewMouseDown(e As MouseButtonEventArgs)
             Dim p As Point = Mouse.GetPosition(Me)
             xoffset = p
+            Focus()
         End Sub
 
         Protected Overrides Sub OnPreviewKeyDown(ByVal e As KeyEventArgs)
@@ -744,6 +747,8 @@ Public Class InsertControls
                 End If
 
             End If
+            ' An arrow press is kept here, so keyboard navigation does not move the focus away.
+            If e.Key >= Key.Left And e.Key <= Key.Down Then e.Handled = True
 
         End Sub
 

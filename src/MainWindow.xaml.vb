@@ -943,6 +943,7 @@ bc.ConvertFromString("White")
                 Dim child As New InsertControls.TextContainer
 
                 child.zIndex = main_editor_canvas.Children.Count + 1
+                Canvas.SetZIndex(child, child.zIndex)
 
                 Dim myCM As ContextMenu = TryCast(Me.FindResource("TextContainerMenuStrip"), ContextMenu)
 
@@ -981,6 +982,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 Dim child As New InsertControls.ImageContainer
 
                 child.zIndex = main_editor_canvas.Children.Count + 1
+                Canvas.SetZIndex(child, child.zIndex)
 
                 Dim myCM As ContextMenu = TryCast(Me.FindResource("ImageContainerMenuStrip"), ContextMenu)
 
@@ -990,6 +992,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 'add the container on the textElement
                 AddHandler child.PreviewMouseRightButtonDown, AddressOf setTargetElement
                 AddHandler child.PreviewMouseLeftButtonDown, AddressOf setTargetElement
+                AddHandler child.PreviewMouseUp, AddressOf setTargetImage
                 Dim bd = New BrushConverter
 
 

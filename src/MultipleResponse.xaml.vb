@@ -62,6 +62,7 @@ Public Class MultipleResponse
         Try
             p = Integer.Parse(t.Text)
             point = p
+            errorlabel.Visibility = Visibility.Hidden
 
         Catch ex As Exception
             errorlabel.Visibility = Visibility.Visible

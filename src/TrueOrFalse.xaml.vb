@@ -147,6 +147,7 @@ Public Class TrueOrFalse
         Try
             p = Integer.Parse(t.Text)
             point = p
+            errorlabel.Visibility = Visibility.Hidden
 
         Catch ex As Exception
             errorlabel.Visibility = Visibility.Visible

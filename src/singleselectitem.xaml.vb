@@ -60,6 +60,8 @@ Public Class singleSelectItem
             ' same order.
             Dim ind = myparentstackpanel.Children.IndexOf(Me)
             parentMc.changeChoiceString(ind, choiceString)
+            ' The ticked row's text is the answer text, so it follows the typing.
+            If choice_pick.IsChecked Then parentMc.setAnswerString(choiceString)
         Catch ex As Exception
 
         End Try
