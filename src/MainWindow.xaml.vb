@@ -1490,70 +1490,6 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     End Sub
 
     ''' <summary>
-    ''' Stores the page or question editor in view into the selected box. loadCanvas calls it on a
-    ''' switch; Save Structure, Save and Total View call it so they read the edits in view.
-    ''' </summary>
-    Private Sub saveSelectedBox()
-        Dim savedIndex As Integer = flow.AllBoxes.IndexOf(flow.selected_box)
-        ' The kind of the previous box decides how the canvas is saved. A question editor's value
-        ' replaces its slot. An information box is replaced by a new object built from the canvas,
-        ' so the stored object changes on every switch.
-        Dim prevBoxIndex As Boxes = (flow.selected_box)
-        Dim infoB As InformationBox = TryCast(flow.selected_box, InformationBox)
-        'save the box type of the prev box, if it differes from the current box, do not replace
-        Dim tfIndex As TrueOrFalseBackEnd = TryCast(flow.selected_box, TrueOrFalseBackEnd)
-        Dim mcIndex As MultipleChoiceBackEnd = TryCast(flow.selected_box, MultipleChoiceBackEnd)
-        Dim MrIndex As MultipleResponseBackend = TryCast(flow.selected_box, MultipleResponseBackend)
-        Dim IAIndex As InputAnswerBackend = TryCast(flow.selected_box, InputAnswerBackend)
-
-
-        'find the numbers of control element in the main canvas and save it
-        If Not tfIndex Is Nothing Then
-            For i = 0 To main_editor_canvas.Children.Count - 1
-
-                Dim elements As TrueOrFalse = TryCast(main_editor_canvas.Children(i), TrueOrFalse)
-                If Not elements Is Nothing Then
-                    flow.saveTrueOrFalse(elements.TFvalue)
-                End If
-            Next
-        ElseIf Not mcIndex Is Nothing Then
-            For i = 0 To main_editor_canvas.Children.Count - 1
-
-                Dim elements As MultipleChoice = TryCast(main_editor_canvas.Children(i), MultipleChoice)
-                If Not elements Is Nothing Then
-                    flow.saveMultipleChoice(elements.MCValue)
-                End If
-            Next
-        ElseIf Not MrIndex Is Nothing Then
-            For i = 0 To main_editor_canvas.Children.Count - 1
-
-                Dim elements As MultipleResponse = TryCast(main_editor_canvas.Children(i), MultipleResponse)
-                If Not elements Is Nothing Then
-                    flow.saveMultipleResponse(elements.MRValue)
-                End If
-            Next
-
-        ElseIf Not IAIndex Is Nothing Then
-            For i = 0 To main_editor_canvas.Children.Count - 1
-
-                Dim elements As InputAnswer = TryCast(main_editor_canvas.Children(i), InputAnswer)
-                If Not elements Is Nothing Then
-                    flow.saveInputAnswer(elements.IAvalue)
-                End If
-            Next
-        ElseIf Not infoB Is Nothing Then
-
-            'if select box
-            Dim targetInformationBox As New InformationBox
-            targetInformationBox = SaveInfoBoxProgress(targetInformationBox)
-            flow.saveInfoBox(targetInformationBox)
-
-        End If
-        ' A save replaces the entry, so selected_box moves to the new one.
-        If savedIndex >= 0 Then flow.selected_box = flow.AllBoxes(savedIndex)
-    End Sub
-
-    ''' <summary>
     ''' The order here matters. First find the clicked kind, then save the canvas into the box that
     ''' is still selected, then switch selected_box to the clicked box, move the highlight, and
     ''' finally load. Saving after the switch would write the old canvas into the new slot. A sender
@@ -1653,6 +1589,70 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
 
     End Sub
+    ''' <summary>
+    ''' Stores the page or question editor in view into the selected box. loadCanvas calls it on a
+    ''' switch; Save Structure, Save and Total View call it so they read the edits in view.
+    ''' </summary>
+    Private Sub saveSelectedBox()
+        Dim savedIndex As Integer = flow.AllBoxes.IndexOf(flow.selected_box)
+        ' The kind of the previous box decides how the canvas is saved. A question editor's value
+        ' replaces its slot. An information box is replaced by a new object built from the canvas,
+        ' so the stored object changes on every switch.
+        Dim prevBoxIndex As Boxes = (flow.selected_box)
+        Dim infoB As InformationBox = TryCast(flow.selected_box, InformationBox)
+        'save the box type of the prev box, if it differes from the current box, do not replace
+        Dim tfIndex As TrueOrFalseBackEnd = TryCast(flow.selected_box, TrueOrFalseBackEnd)
+        Dim mcIndex As MultipleChoiceBackEnd = TryCast(flow.selected_box, MultipleChoiceBackEnd)
+        Dim MrIndex As MultipleResponseBackend = TryCast(flow.selected_box, MultipleResponseBackend)
+        Dim IAIndex As InputAnswerBackend = TryCast(flow.selected_box, InputAnswerBackend)
+
+
+        'find the numbers of control element in the main canvas and save it
+        If Not tfIndex Is Nothing Then
+            For i = 0 To main_editor_canvas.Children.Count - 1
+
+                Dim elements As TrueOrFalse = TryCast(main_editor_canvas.Children(i), TrueOrFalse)
+                If Not elements Is Nothing Then
+                    flow.saveTrueOrFalse(elements.TFvalue)
+                End If
+            Next
+        ElseIf Not mcIndex Is Nothing Then
+            For i = 0 To main_editor_canvas.Children.Count - 1
+
+                Dim elements As MultipleChoice = TryCast(main_editor_canvas.Children(i), MultipleChoice)
+                If Not elements Is Nothing Then
+                    flow.saveMultipleChoice(elements.MCValue)
+                End If
+            Next
+        ElseIf Not MrIndex Is Nothing Then
+            For i = 0 To main_editor_canvas.Children.Count - 1
+
+                Dim elements As MultipleResponse = TryCast(main_editor_canvas.Children(i), MultipleResponse)
+                If Not elements Is Nothing Then
+                    flow.saveMultipleResponse(elements.MRValue)
+                End If
+            Next
+
+        ElseIf Not IAIndex Is Nothing Then
+            For i = 0 To main_editor_canvas.Children.Count - 1
+
+                Dim elements As InputAnswer = TryCast(main_editor_canvas.Children(i), InputAnswer)
+                If Not elements Is Nothing Then
+                    flow.saveInputAnswer(elements.IAvalue)
+                End If
+            Next
+        ElseIf Not infoB Is Nothing Then
+
+            'if select box
+            Dim targetInformationBox As New InformationBox
+            targetInformationBox = SaveInfoBoxProgress(targetInformationBox)
+            flow.saveInfoBox(targetInformationBox)
+
+        End If
+        ' A save replaces the entry, so selected_box moves to the new one.
+        If savedIndex >= 0 Then flow.selected_box = flow.AllBoxes(savedIndex)
+    End Sub
+
 
     ''' <summary>
     ''' A box of another kind leaves the canvas unchanged.
