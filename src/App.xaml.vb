@@ -14,7 +14,9 @@ Public Class ListRandomizer
     End Sub
     Function randomize()
         Try
-
+            ' Each call starts from the whole input again.
+            ruin_list = New List(Of String)(target_list)
+            newlist = New List(Of String)
 
             For i = 0 To target_list.Count - 1
                 ' Rnd lies in [0, 1): with 4 items left and Rnd 0.9, Int(3.6) picks index 3.

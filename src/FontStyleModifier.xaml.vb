@@ -68,17 +68,18 @@ Public Class FontStyleModifier
     End Sub
     Public Sub loadStyle()
         ' Reads the selection's style so each flag and highlight match it; the next click then
-        ' applies the opposite.
-        Dim fontWeight As FontWeight = targetContainer.my_rtb_child.Selection.GetPropertyValue(TextElement.FontWeightProperty)
-        If fontWeight = FontWeights.Bold Then
+        ' applies the opposite. A selection of mixed styles gives an unset value, which counts as
+        ' neither bold nor italic.
+        Dim fontWeight As Object = targetContainer.my_rtb_child.Selection.GetPropertyValue(TextElement.FontWeightProperty)
+        If FontWeights.Bold.Equals(fontWeight) Then
             bold = True
             BoldButton.Background = Brushes.Yellow
         Else
             bold = False
             BoldButton.Background = Brushes.Transparent
         End If
-        Dim fontStyle As FontStyle = targetContainer.my_rtb_child.Selection.GetPropertyValue(TextElement.FontStyleProperty)
-        If fontStyle = FontStyles.Italic Then
+        Dim fontStyle As Object = targetContainer.my_rtb_child.Selection.GetPropertyValue(TextElement.FontStyleProperty)
+        If FontStyles.Italic.Equals(fontStyle) Then
             italic = True
             ItalicButton.Background = Brushes.Yellow
         Else

@@ -11,6 +11,7 @@ Public Class FormatChanger
         Dim target_rtb_for_change As RichTextBox = New RichTextBox
         target_rtb_for_change.Rtf = oldRtf
         strNewFormat = target_rtb_for_change.Rtf
+        target_rtb_for_change.Dispose()
 
 
         Return strNewFormat

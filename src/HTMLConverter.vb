@@ -156,10 +156,11 @@ Public Class HTMLConverter
                 RTF = RTF.Replace(tmpendRegex_1, "")
             End If
 
+            ' The text is HTML-encoded first, so what the user typed shows as text, not markup.
+            RTF = RTF.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
             ' Escaped backslashes are swapped for a placeholder before the control-word scan so
             ' they are not read as the start of a word. The leading space ends any word in front
-            ' of it, and that space stays in the output after "^^^" is turned back into a
-            ' backslash.
+            ' of it, and goes with the placeholder when " ^^^" is turned back into a backslash.
             RTF = RTF.Replace("\\", " ^^^") '入力としてエスケープするバックスラッシュはあとで元に戻す
             RTF = RTF.Replace("\li0", "")
             RTF = RTF.Replace("\ri0", "")
@@ -201,8 +202,8 @@ Public Class HTMLConverter
             ' produced fonts1. At least one entry is required.
             Dim family As String = fonts(0)
             Dim color As String = "rgb(0,0,0)"
-            ' This is the size before any "\fs" word. This converter writes the number unchanged
-            ' as px, so "\fs24" gives 24px.
+            ' This is the size before any "\fs" word. Sizes are scaled by 0.7 as in RTF_To_HTML_2,
+            ' so "\fs24" gives 16.8px.
             Dim fSize As Integer = 24
             Dim bool_UnderLine As Boolean = False
             Dim bool_StrikeThrough As Boolean = False
@@ -268,11 +269,11 @@ Public Class HTMLConverter
                 ElseIf targetLine = "\ul" Then
                     bool_UnderLine = True
 
-                ElseIf targetLine = "\super" Or targetLine.Contains("\up") Then
+                ElseIf targetLine = "\super" Or (targetLine.Contains("\up") And targetLine <> "\up0") Then
                     bool_super = True
                     bool_sub = False
 
-                ElseIf targetLine = "\sub" Or targetLine.Contains("\dn") Then
+                ElseIf targetLine = "\sub" Or (targetLine.Contains("\dn") And targetLine <> "\dn0") Then
                     bool_sub = True
                     bool_super = False
 
@@ -401,7 +402,7 @@ Public Class HTMLConverter
                         style = style + " font-style: italic;"
                     End If
 
-                    Dim SpanElement As String = "<span style='" + "font-family:" + family + ";" + "font-size:" + fSize.ToString + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
+                    Dim SpanElement As String = "<span style='" + "font-family:" + family + ";" + "font-size:" + (fSize * 0.7).ToString(Globalization.CultureInfo.InvariantCulture) + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
                     RTF = replaceFirst(RTF, targetLine, SpanElement)
                     bool_fragd = True
                 ElseIf bool_ContainsNoControlWords = False And bool_fragd = True Then
@@ -430,7 +431,7 @@ Public Class HTMLConverter
                         style = style + " font-style: italic;"
                     End If
 
-                    Dim SpanElement As String = "</span><span style='" + "font-family:" + family + ";" + "font-size:" + fSize.ToString + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
+                    Dim SpanElement As String = "</span><span style='" + "font-family:" + family + ";" + "font-size:" + (fSize * 0.7).ToString(Globalization.CultureInfo.InvariantCulture) + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
 
                     RTF = replaceFirst(RTF, targetLine, SpanElement)
                 Else
@@ -440,9 +441,9 @@ Public Class HTMLConverter
 
             End While
 
-            RTF = RTF.Replace(">>>>", "}")
-            RTF = RTF.Replace("<<<<", "{")
-            RTF = RTF.Replace("^^^", "\")
+            RTF = RTF.Replace(" >>>>", "}")
+            RTF = RTF.Replace(" <<<<", "{")
+            RTF = RTF.Replace(" ^^^", "\")
 
             ' Each control word's ending space is left behind after its tag, so a space that
             ' directly follows a ">" is removed.
@@ -666,6 +667,8 @@ Public Class HTMLConverter
             ' tables is discarded here.
             startRegex_2 = RTF.IndexOf("\viewkind")
             RTF = RTF.Substring(startRegex_2, RTF.Length - startRegex_2)
+            ' The text is HTML-encoded first, so what the user typed shows as text, not markup.
+            RTF = RTF.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
 
             'まだ分解されていない部分については文字列部として処理する.
             '""エスケープされたバックスラッシュはあとで元に戻す
@@ -778,11 +781,11 @@ Public Class HTMLConverter
                 ElseIf targetLine = "\ul" Then
                     bool_UnderLine = True
                     '"\up"で指数の指定
-                ElseIf targetLine = "\super" Or targetLine.Contains("\up") Then
+                ElseIf targetLine = "\super" Or (targetLine.Contains("\up") And targetLine <> "\up0") Then
                     bool_super = True
                     bool_sub = False
                     '"\dn"でインデックスの指定
-                ElseIf targetLine = "\sub" Or targetLine.Contains("\dn") Then
+                ElseIf targetLine = "\sub" Or (targetLine.Contains("\dn") And targetLine <> "\dn0") Then
                     bool_sub = True
                     bool_super = False
                     '"\i"でイタリックの強制
@@ -896,7 +899,7 @@ Public Class HTMLConverter
                     End If
 
                     ' Sizes are scaled by 0.7, so "\fs24" gives 16.8px.
-                    Dim SpanElement As String = "<span style='" + "font-family:" + family + ";" + "font-size:" + (fSize * 0.7).ToString + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
+                    Dim SpanElement As String = "<span style='" + "font-family:" + family + ";" + "font-size:" + (fSize * 0.7).ToString(Globalization.CultureInfo.InvariantCulture) + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
                     RTF = replaceFirst(RTF, targetLine, SpanElement)
                     bool_fragd = True
                 ElseIf bool_ContainsNoControlWords = False And bool_fragd = True Then
@@ -925,7 +928,7 @@ Public Class HTMLConverter
                         style = style + " font-style: italic;"
                     End If
 
-                    Dim SpanElement As String = "</span><span style='" + "font-family:" + family + ";" + "font-size:" + (fSize * 0.7).ToString + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
+                    Dim SpanElement As String = "</span><span style='" + "font-family:" + family + ";" + "font-size:" + (fSize * 0.7).ToString(Globalization.CultureInfo.InvariantCulture) + "px;" + "color:" + color + ";" + style + "background-color:" + backColor + "'>"
 
                     RTF = replaceFirst(RTF, targetLine, SpanElement)
                 Else
@@ -935,15 +938,16 @@ Public Class HTMLConverter
 
             End While
 
-            While RTF.Contains(">>>>")
-                RTF = replaceFirst(RTF, ">>>>", "}")
+            ' Each placeholder goes with the space put in front of it.
+            While RTF.Contains(" >>>>")
+                RTF = replaceFirst(RTF, " >>>>", "}")
             End While
 
-            While RTF.Contains("<<<<")
-                RTF = replaceFirst(RTF, "<<<<", "{")
+            While RTF.Contains(" <<<<")
+                RTF = replaceFirst(RTF, " <<<<", "{")
             End While
 
-            RTF = RTF.Replace("^^^", "\")
+            RTF = RTF.Replace(" ^^^", "\")
 
             RTF = RTF.Replace("> ", ">")
 
@@ -1009,8 +1013,7 @@ Public Class HTMLConverter
 
             ''' <summary>
             ''' Expects the string form of a colour, such as "#FF336699". Anything ColorConverter
-            ''' cannot parse falls back to "rgba(0,0,0,255)". The alpha is written as its 0 to 255
-            ''' byte.
+            ''' cannot parse falls back to "rgba(0,0,0,1)". The alpha byte is written as CSS's 0 to 1.
             ''' </summary>
             Private Function ColorStringToHTMLValue(ByVal col As String)
                 Try
@@ -1019,10 +1022,10 @@ Public Class HTMLConverter
                     Dim BrushCon As New System.Windows.Media.ColorConverter
                     Dim CM As Color = System.Windows.Media.ColorConverter.ConvertFromString(col)
                     Dim tmps As String
-                    tmps = "rgba(" + CM.R.ToString + "," + CM.G.ToString + "," + CM.B.ToString + "," + CM.A.ToString + ")"
+                    tmps = "rgba(" + CM.R.ToString + "," + CM.G.ToString + "," + CM.B.ToString + "," + (CM.A / 255).ToString(Globalization.CultureInfo.InvariantCulture) + ")"
                     Return tmps
                 Catch
-                    Return "rgba(0,0,0,255)"
+                    Return "rgba(0,0,0,1)"
                 End Try
             End Function
 
@@ -1086,9 +1089,8 @@ Public Class HTMLConverter
                 ElseIf target.backgroundType = "Image" Then
                     '背景色が画像の場合
                     Dim tmps As Brush = target.MainBackColor
-                    ' The URL is the application base directory followed by the image source's
-                    ' string form, so that form must be a path relative to it.
-                    inlineSTYLEs = inlineSTYLEs + "background-image: url(" + System.AppDomain.CurrentDomain.BaseDirectory + target.MainBorderBackgroundImage.ImageSource.ToString + ");" + "background-size:100% 100%;background-repeat:no-repeat;"
+                    ' The URL is the image source's string form, the file URI it was loaded from.
+                    inlineSTYLEs = inlineSTYLEs + "background-image: url(" + target.MainBorderBackgroundImage.ImageSource.ToString + ");" + "background-size:100% 100%;background-repeat:no-repeat;"
                 End If
 
                 HTML_STR = HTML_STR + "style = '" + inlineSTYLEs + "'>"
@@ -1110,11 +1112,11 @@ Public Class HTMLConverter
                     ' keywords, which ignore case.
                     Dim tmpt4 As String = tc.my_rtb_child.Document.TextAlignment.ToString
 
-                    styleforChild = styleforChild + "width:" + tmpt0.ToString + "%;"
-                    styleforChild = styleforChild + "height:" + tmpt1.ToString + "%;"
+                    styleforChild = styleforChild + "width:" + tmpt0.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
+                    styleforChild = styleforChild + "height:" + tmpt1.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
                     ' Text containers are moved up by 1.5 percentage points, and image containers
                     ' are not.
-                    styleforChild = styleforChild + "position:absolute;top:" + (tmpt2 - 1.5).ToString + "%;left:" + tmpt3.ToString + "%;z-index:" + tc.zIndex.ToString + ";"
+                    styleforChild = styleforChild + "position:absolute;top:" + (tmpt2 - 1.5).ToString(Globalization.CultureInfo.InvariantCulture) + "%;left:" + tmpt3.ToString(Globalization.CultureInfo.InvariantCulture) + "%;z-index:" + tc.zIndex.ToString + ";"
                     If determineTransparent(tc.BorderBrush) = False Then
                         Dim tmps = ColorStringToHTMLValue(tempConvert.ConvertToString(tc.BorderBrush))
                         styleforChild = styleforChild + "border-color:" + tmps + ";"
@@ -1153,8 +1155,8 @@ Public Class HTMLConverter
                     Dim tmpt1 As Double = ((imgc.Height / target.height) * 100)
                     Dim tmpt2 As Double = ((Canvas.GetTop(imgc) / target.height) * 100)
                     Dim tmpt3 As Double = ((Canvas.GetLeft(imgc) / target.width) * 100)
-                    styleforChild = styleforChild + "width:" + tmpt0.ToString + "%;"
-                    styleforChild = styleforChild + "height:" + tmpt1.ToString + "%;"
+                    styleforChild = styleforChild + "width:" + tmpt0.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
+                    styleforChild = styleforChild + "height:" + tmpt1.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
                     If determineTransparent(imgc.BorderBrush) = False Then
                         Dim tmps = ColorStringToHTMLValue(tempConvert.ConvertToString(imgc.BorderBrush))
                         styleforChild = styleforChild + "border-color:" + tmps + ";"
@@ -1172,13 +1174,13 @@ Public Class HTMLConverter
                     styleforChild = styleforChild + "border-top-right-radius:" + radiusBalance(imgc.CornerRadius.TopRight)
                     styleforChild = styleforChild + "border-bottom-left-radius:" + radiusBalance(imgc.CornerRadius.BottomLeft)
                     styleforChild = styleforChild + "border-bottom-right-radius:" + radiusBalance(imgc.CornerRadius.BottomRight)
-                    styleforChild = styleforChild + "position:absolute;top:" + tmpt2.ToString + "%;left:" + tmpt3.ToString + "%;z-index:" + imgc.zIndex.ToString + ";"
+                    styleforChild = styleforChild + "position:absolute;top:" + tmpt2.ToString(Globalization.CultureInfo.InvariantCulture) + "%;left:" + tmpt3.ToString(Globalization.CultureInfo.InvariantCulture) + "%;z-index:" + imgc.zIndex.ToString + ";"
 
                     ' Every image container's background must be an ImageBrush. Otherwise tImgb is
                     ' Nothing and reading ImageSource throws.
                     Dim tImgb As ImageBrush = TryCast(imgc.Background, ImageBrush)
                     'ImageBrushにブラシ部分をキャスト
-                    Dim tImg As String = "<img src=" + """" + System.AppDomain.CurrentDomain.BaseDirectory + tImgb.ImageSource.ToString + """" + " style=" + """" + styleforChild + """" + ">"
+                    Dim tImg As String = "<img src=" + """" + tImgb.ImageSource.ToString + """" + " style=" + """" + styleforChild + """" + ">"
                     HTML_STR = HTML_STR + tImg
                 Next
 

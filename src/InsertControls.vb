@@ -214,7 +214,7 @@ Public Class InsertControls
         End Sub
         Protected Overrides Sub OnMouseLeftButtonUp(ByVal e As MouseButtonEventArgs)
 
-            MyBase.OnMouseLeftButtonDown(e)
+            MyBase.OnMouseLeftButtonUp(e)
 
             Panel.SetZIndex(Me, zIndex)
 
@@ -773,7 +773,7 @@ Public Class InsertControls
 
         Protected Overrides Sub OnMouseLeftButtonUp(ByVal e As MouseButtonEventArgs)
 
-            MyBase.OnMouseLeftButtonDown(e)
+            MyBase.OnMouseLeftButtonUp(e)
 
             Panel.SetZIndex(Me, zIndex)
 

@@ -613,8 +613,9 @@ bc.ConvertFromString("White")
 
     ''' <summary>
     ''' The picture is copied into the resources folder so the zipped quiz carries it, and loaded
-    ''' through that relative path. A file with the same name is overwritten, and if the write
-    ''' fails, the copy already there is used.
+    ''' from that copy's full path, whose file URI the previews show (a relative Uri would be
+    ''' looked up among the program's own resources). A file with the same name is overwritten,
+    ''' and if the write fails, the copy already there is used.
     ''' </summary>
     Public Function loadResourceImage(ByVal fileName As String) As System.Windows.Media.Imaging.BitmapImage
         Dim filebytes As Byte() = File.ReadAllBytes(fileName)
@@ -625,7 +626,13 @@ bc.ConvertFromString("White")
         Catch ex As Exception
             'dont save the file again
         End Try
-        Return New System.Windows.Media.Imaging.BitmapImage(New Uri(savePath, UriKind.Relative))
+        Dim resourceImage As New System.Windows.Media.Imaging.BitmapImage()
+        resourceImage.BeginInit()
+        ' Read whole at once, so the copy is not held open and can still be replaced or deleted.
+        resourceImage.CacheOption = System.Windows.Media.Imaging.BitmapCacheOption.OnLoad
+        resourceImage.UriSource = New Uri(Path.GetFullPath(savePath))
+        resourceImage.EndInit()
+        Return resourceImage
     End Function
 
     Private Sub setBoxTypeInformation(sender As Object, e As MouseEventArgs)

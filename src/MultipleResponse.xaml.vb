@@ -182,6 +182,7 @@ Public Class MultipleResponse
         End If
         flow.Children.Clear()
         choiceStringList.Clear()
+        answersList.Clear()
 
         ' Each answer is recorded before its row is added, because addSelectionWithValue reads
         ' answersList to check the row.

@@ -425,7 +425,7 @@ Public Class TinyBoxes
                     ' Scans from the first digit to the next backslash or space. i ends as the
                     ' length of the marker plus digits once \fs has become the two-character \z:
                     ' "\fs24 " gives i = 4 and targetstring "\z24".
-                    While (rtf.Substring(indexofFs + i + 1, 1) <> "\") And (rtf.Substring(indexofFs + i + 1, 1) <> " ") And (rtf.Substring(indexofFs + i + 1, 1) <> vbNewLine)
+                    While (rtf.Substring(indexofFs + i + 1, 1) <> "\") And (rtf.Substring(indexofFs + i + 1, 1) <> " ") And Not vbNewLine.Contains(rtf.Substring(indexofFs + i + 1, 1))
                         i += 1
                     End While
                     rtf = replaceFirst(rtf, "\fs", "\z")
@@ -441,7 +441,8 @@ Public Class TinyBoxes
                         fontsize += 4
                     End If
 
-                    rtf = replaceFirst(rtf, targetstring, ("\z" + fontsize.ToString()))
+                    ' Replaced where it stands: an earlier, already shrunk size may read the same.
+                    rtf = rtf.Remove(indexofFs, i).Insert(indexofFs, "\z" + fontsize.ToString())
 
                 End While
 

@@ -680,6 +680,7 @@ Public Class XMLConverter
         multipleChoice.MainBorderThickness = 1.0
         multipleChoice.questionString = questionString
         multipleChoice.answerString = Fanswer
+        multipleChoice.answer = xmlDoc.DocumentElement.SelectSingleNode("Answer").InnerText
         multipleChoice.points = Fpoints
 
         ' Now we must parse the choice string list

@@ -60,10 +60,10 @@ Public Class MultipleSelect
     End Sub
 
     ''' <summary>
-    ''' PreviewMouseDown runs before the checkbox toggles itself. checkState flips here so that it
-    ''' mirrors the tick.
+    ''' Click runs once the checkbox has toggled itself, by mouse or keyboard. checkState flips here
+    ''' so that it mirrors the tick.
     ''' </summary>
-    Private Sub CheckBox_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs)
+    Private Sub CheckBox_Click(sender As Object, e As RoutedEventArgs)
         If checkState = True Then
             parentMr.answersList.Remove(choiceString)
             checkState = False

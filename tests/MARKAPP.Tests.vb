@@ -21,11 +21,25 @@ Public Class PreviewTests
         Assert.DoesNotContain("\", html)
     End Sub
 
-    <Fact>
-    Public Sub ConvertRestoresEscapedBracesAndBackslashes()
-        Dim html As String = New HTMLConverter.RTF_To_HTML_2().convert(
-            Header & "\pard\cf1\f0\fs40 a\{b\}c\\d\par" & vbCrLf & "}" & vbCrLf)
-        Assert.Contains(">a {b }c \d", html)
+    ''' <summary>
+    ''' Both converters (the older one makes a run only at \ltrch), on a culture with a decimal
+    ''' comma: typed markup and escaped characters come out as text, \up0 ends the superscript,
+    ''' and sizes are CSS numbers.
+    ''' </summary>
+    <Theory>
+    <InlineData(False, "\pard\cf1\f0\fs25 a<i> & x> y\{b\}c\\d\up6 x\up0 z\par")>
+    <InlineData(True, "\pard\f0\fs25\ltrch a<i> & x> y\{b\}c\\d\up6\ltrch x\up0\ltrch z\par")>
+    Public Sub ConvertWritesTypedTextAsTextAndEndsSuperscriptAtUp0(older As Boolean, body As String)
+        Dim culture = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim rtf As String = Header & body & vbCrLf & "}" & vbCrLf
+            Dim html As String = If(older, New HTMLConverter.RTF_To_HTML_1().convert(rtf), New HTMLConverter.RTF_To_HTML_2().convert(rtf))
+            Dim run = Function(align As String, text As String) "<span style='font-family:Segoe UI;font-size:17.5px;color:rgb(0,0,0);vertical-align:" & align & ";background-color:transparent'>" & text
+            Assert.Contains(run("baseline", "a&lt;i&gt; &amp; x&gt; y{b}c\d</span>") & run("super", "x</span>") & run("baseline", "z"), html)
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
