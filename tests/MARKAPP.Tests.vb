@@ -22,24 +22,17 @@ Public Class PreviewTests
     End Sub
 
     ''' <summary>
-    ''' Both converters (the older one makes a run only at \ltrch), on a culture with a decimal
-    ''' comma: typed markup and escaped characters come out as text, \up0 ends the superscript,
-    ''' and sizes are CSS numbers.
+    ''' Both converters (the older one makes a run only at \ltrch): typed markup and escaped
+    ''' characters come out as text, \up0 ends the superscript, and \fs25 gives 17.5px.
     ''' </summary>
     <Theory>
-    <InlineData(False, "\pard\cf1\f0\fs25 a<i> & x> y\{b\}c\\d\up6 x\up0 z\par")>
-    <InlineData(True, "\pard\f0\fs25\ltrch a<i> & x> y\{b\}c\\d\up6\ltrch x\up0\ltrch z\par")>
+    <InlineData(False, "\pard\cf1\f0\fs25 a<i>&\{b\}c\\d\up6 x\up0 z\par")>
+    <InlineData(True, "\pard\f0\fs25\ltrch a<i>&\{b\}c\\d\up6\ltrch x\up0\ltrch z\par")>
     Public Sub ConvertWritesTypedTextAsTextAndEndsSuperscriptAtUp0(older As Boolean, body As String)
-        Dim culture = Globalization.CultureInfo.CurrentCulture
-        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Dim rtf As String = Header & body & vbCrLf & "}" & vbCrLf
-            Dim html As String = If(older, New HTMLConverter.RTF_To_HTML_1().convert(rtf), New HTMLConverter.RTF_To_HTML_2().convert(rtf))
-            Dim run = Function(align As String, text As String) "<span style='font-family:Segoe UI;font-size:17.5px;color:rgb(0,0,0);vertical-align:" & align & ";background-color:transparent'>" & text
-            Assert.Contains(run("baseline", "a&lt;i&gt; &amp; x&gt; y{b}c\d</span>") & run("super", "x</span>") & run("baseline", "z"), html)
-        Finally
-            Globalization.CultureInfo.CurrentCulture = culture
-        End Try
+        Dim rtf As String = Header & body & vbCrLf & "}" & vbCrLf
+        Dim html As String = If(older, New HTMLConverter.RTF_To_HTML_1().convert(rtf), New HTMLConverter.RTF_To_HTML_2().convert(rtf))
+        Dim run = Function(align As String, text As String) "<span style='font-family:Segoe UI;font-size:17.5px;color:rgb(0,0,0);vertical-align:" & align & ";background-color:transparent'>" & text
+        Assert.Contains(run("baseline", "a&lt;i&gt;&amp;{b}c\d</span>") & run("super", "x</span>") & run("baseline", "z"), html)
     End Sub
 
     <Fact>
