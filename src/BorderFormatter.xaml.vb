@@ -12,8 +12,8 @@ Public Class BorderFormatter
         colList = New List(Of colText)
 
         For Each c In propInfoList
-            ' Transparent is meant to be left out of the list and reached only through the dotted
-            ' fallback in the selection handler.
+            ' Is compares references, and a reflected name is not this literal's string, so
+            ' Transparent is listed, labelled None, and the selection handler draws it dotted.
             If c.Name Is "Transparent" Then
 
             Else

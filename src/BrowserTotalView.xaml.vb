@@ -40,9 +40,9 @@ Public Class BrowserTotalView
     End Sub
 
     Private Sub executeJavascript(javascript As String)
-        Dim frame As IFrame
+        Dim frame As IFrame = myBrowser.GetMainFrame()
         If myBrowser.CanExecuteJavascriptInMainFrame Then
-            frame.EvaluateScriptAsync("alert('Hello world');", "about:blank")
+            frame.EvaluateScriptAsync(javascript, "about:blank")
         End If
     End Sub
 End Class

@@ -16,6 +16,7 @@ End Namespace
 Namespace CefSharp.Wpf
     Public Class ChromiumWebBrowser
         Inherits ContentControl
+        Implements IFrame
         Private ReadOnly browser As New WebBrowser()
         Private _address As String
         ''' <summary>Not used by this stand-in; kept so callers can clear it.</summary>
@@ -44,5 +45,15 @@ Namespace CefSharp.Wpf
                 Return browser.Document IsNot Nothing
             End Get
         End Property
+
+        ''' <summary>The one page this stand-in shows is its main frame.</summary>
+        Public Function GetMainFrame() As IFrame
+            Return Me
+        End Function
+
+        ''' <summary>Runs the script through the page's own eval and hands back its value.</summary>
+        Public Function EvaluateScriptAsync(script As String, scriptUrl As String) As Task(Of Object) Implements IFrame.EvaluateScriptAsync
+            Return Task.FromResult(browser.InvokeScript("eval", script))
+        End Function
     End Class
 End Namespace
