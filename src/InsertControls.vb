@@ -1,4 +1,3 @@
-Imports CefSharp
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Controls
@@ -124,15 +123,13 @@ Public Class InsertControls
         End Sub
 
 
-        Dim xoffset As Point = New Point(0, 0)
+        Dim grabOffset As Point = New Point(0, 0)
         Protected Overrides Sub OnPreviewMouseDown(e As MouseButtonEventArgs)
-
-            Dim p As Point = Mouse.GetPosition(Me)
 
             ' The grab point inside the box is kept so a drag holds that point under the pointer.
             ' Grabbing at (10, 5) and moving the pointer to (110, 55) on the canvas puts the box
             ' at Left 100, Top 50.
-            xoffset = p
+            grabOffset = Mouse.GetPosition(Me)
 
         End Sub
 
@@ -157,13 +154,13 @@ Public Class InsertControls
             ' Parent must be a Canvas, or CType throws InvalidCastException. Each arrow press
             ' moves 1 unit within the same bounds as a drag. Nothing moves while resizing or
             ' editing text.
-            Dim myconta As Canvas = CType(Me.Parent, Canvas)
+            Dim parentCanvas As Canvas = CType(Me.Parent, Canvas)
             If e.Key = Key.Right Then
                 If move = True Then
                     Dim cx As Double = Canvas.GetLeft(Me) + 1
-                    If cx + Width >= myconta.Width - margin_end Then
+                    If cx + Width >= parentCanvas.Width - margin_end Then
 
-                        cx = myconta.Width - Width - margin_end
+                        cx = parentCanvas.Width - Width - margin_end
                     End If
 
                     Canvas.SetLeft(Me, cx)
@@ -180,19 +177,19 @@ Public Class InsertControls
             ElseIf e.Key = Key.Down Then
 
                 If move = True Then
-                    Dim cx As Double = Canvas.GetTop(Me) + 1
-                    If cx + Height >= myconta.Height - margin_end Then
-                        cx = myconta.Height - Height - margin_end
+                    Dim cy As Double = Canvas.GetTop(Me) + 1
+                    If cy + Height >= parentCanvas.Height - margin_end Then
+                        cy = parentCanvas.Height - Height - margin_end
                     End If
-                    Canvas.SetTop(Me, cx)
+                    Canvas.SetTop(Me, cy)
                 End If
             ElseIf e.Key = Key.Up Then
                 If move = True Then
-                    Dim cx As Double = Canvas.GetTop(Me) - 1
-                    If cx <= margin_end Then
-                        cx = margin_end
+                    Dim cy As Double = Canvas.GetTop(Me) - 1
+                    If cy <= margin_end Then
+                        cy = margin_end
                     End If
-                    Canvas.SetTop(Me, cx)
+                    Canvas.SetTop(Me, cy)
                 End If
 
             End If
@@ -243,58 +240,58 @@ Public Class InsertControls
                 ' Each band is 15 units deep from its edge. Corners are tested before single edges
                 ' because a corner point satisfies both. With the 40-unit minimum, a box 40 high
                 ' has only rows 15 to 25 left as the middle where moving is chosen.
-                Dim isTglh = mp.Y < 15
-                Dim isTglw = mp.X < 15
-                Dim isTgle = mp.X > Width - 15
-                Dim isTgls = mp.Y > Height - 15
+                Dim isNorth = mp.Y < 15
+                Dim isWest = mp.X < 15
+                Dim isEast = mp.X > Width - 15
+                Dim isSouth = mp.Y > Height - 15
 
 
                 ' While textEdit is True no edge band applies, so the pointer keeps the IBeam and
                 ' move stays False. Within this class only setMoveable clears textEdit.
-                If isTglh And isTglw And textEdit = False Then
+                If isNorth And isWest And textEdit = False Then
                     current_cursor = Cursors.SizeNWSE
                     Cursor = Cursors.SizeNWSE
                     move = False
                     resize = True
                     resizeTarget = "NW"
-                ElseIf isTglh And isTgle And textEdit = False Then
+                ElseIf isNorth And isEast And textEdit = False Then
                     current_cursor = Cursors.SizeNESW
                     Me.Cursor = Cursors.SizeNESW
                     move = False
                     resize = True
                     resizeTarget = "NE"
-                ElseIf isTgls And isTgle And textEdit = False Then
+                ElseIf isSouth And isEast And textEdit = False Then
                     current_cursor = Cursors.SizeNWSE
                     Cursor = Cursors.SizeNWSE
                     move = False
                     resize = True
                     resizeTarget = "SE"
-                ElseIf isTgls And isTglw And textEdit = False Then
+                ElseIf isSouth And isWest And textEdit = False Then
                     current_cursor = Cursors.SizeNESW
                     Cursor = Cursors.SizeNESW
                     move = False
                     resize = True
                     resizeTarget = "SW"
-                ElseIf isTglh And textEdit = False Then
+                ElseIf isNorth And textEdit = False Then
                     current_cursor = Cursors.SizeNS
                     Cursor = Cursors.SizeNS
                     move = False
                     resize = True
                     resizeTarget = "N"
-                ElseIf isTglw And textEdit = False Then
+                ElseIf isWest And textEdit = False Then
                     Me.Cursor = Cursors.SizeWE
                     current_cursor = Cursors.SizeWE
 
                     move = False
                     resize = True
                     resizeTarget = "W"
-                ElseIf isTgle And textEdit = False Then
+                ElseIf isEast And textEdit = False Then
                     current_cursor = Cursors.SizeWE
                     Cursor = Cursors.SizeWE
                     move = False
                     resize = True
                     resizeTarget = "E"
-                ElseIf isTgls And textEdit = False Then
+                ElseIf isSouth And textEdit = False Then
                     current_cursor = Cursors.SizeNS
                     Cursor = Cursors.SizeNS
                     move = False
@@ -328,8 +325,8 @@ Public Class InsertControls
                 ' Left 700. Only one side is applied per move, and the right side is tested first.
                 ' The canvas Width and Height must be set explicitly: unset, they are NaN, every
                 ' comparison with NaN is False, and no clamp happens.
-                Dim x = mousePos.X - xoffset.X
-                Dim y = mousePos.Y - xoffset.Y
+                Dim x = mousePos.X - grabOffset.X
+                Dim y = mousePos.Y - grabOffset.Y
 
                 ' check for boundaries
 
@@ -675,7 +672,7 @@ Public Class InsertControls
 
         Public Property margin_end = 0
 
-        Dim xoffset As Point = New Point(0, 0)
+        Dim grabOffset As Point = New Point(0, 0)
 
         Private Shared _TextWeightModifier As FontStyleModifier
 
@@ -700,21 +697,20 @@ Public Class InsertControls
         End Property
 
         Protected Overrides Sub OnPreviewMouseDown(e As MouseButtonEventArgs)
-            Dim p As Point = Mouse.GetPosition(Me)
-            xoffset = p
+            grabOffset = Mouse.GetPosition(Me)
             Focus()
         End Sub
 
         Protected Overrides Sub OnPreviewKeyDown(ByVal e As KeyEventArgs)
 
             MyBase.OnPreviewKeyDown(e)
-            Dim myconta As Canvas = CType(Me.Parent, Canvas)
+            Dim parentCanvas As Canvas = CType(Me.Parent, Canvas)
             If e.Key = Key.Right Then
                 If move = True Then
                     Dim cx As Double = Canvas.GetLeft(Me) + 1
-                    If cx + Width >= myconta.Width - margin_end Then
+                    If cx + Width >= parentCanvas.Width - margin_end Then
 
-                        cx = myconta.Width - Width - margin_end
+                        cx = parentCanvas.Width - Width - margin_end
                     End If
 
                     Canvas.SetLeft(Me, cx)
@@ -731,19 +727,19 @@ Public Class InsertControls
             ElseIf e.Key = Key.Down Then
 
                 If move = True Then
-                    Dim cx As Double = Canvas.GetTop(Me) + 1
-                    If cx + Height >= myconta.Height - margin_end Then
-                        cx = myconta.Height - Height - margin_end
+                    Dim cy As Double = Canvas.GetTop(Me) + 1
+                    If cy + Height >= parentCanvas.Height - margin_end Then
+                        cy = parentCanvas.Height - Height - margin_end
                     End If
-                    Canvas.SetTop(Me, cx)
+                    Canvas.SetTop(Me, cy)
                 End If
             ElseIf e.Key = Key.Up Then
                 If move = True Then
-                    Dim cx As Double = Canvas.GetTop(Me) - 1
-                    If cx <= margin_end Then
-                        cx = margin_end
+                    Dim cy As Double = Canvas.GetTop(Me) - 1
+                    If cy <= margin_end Then
+                        cy = margin_end
                     End If
-                    Canvas.SetTop(Me, cx)
+                    Canvas.SetTop(Me, cy)
                 End If
 
             End If
@@ -786,58 +782,58 @@ Public Class InsertControls
             MyBase.OnPreviewMouseMove(e)
             If e.LeftButton = Input.MouseButtonState.Released Then
                 Dim mp = Mouse.GetPosition(Me)
-                Dim isTglh = mp.Y < 15
-                Dim isTglw = mp.X < 15
-                Dim isTgle = mp.X > Width - 15
-                Dim isTgls = mp.Y > Height - 15
+                Dim isNorth = mp.Y < 15
+                Dim isWest = mp.X < 15
+                Dim isEast = mp.X > Width - 15
+                Dim isSouth = mp.Y > Height - 15
 
 
                 ' Image frames have no text-edit mode, so the edge bands always apply.
-                If isTglh And isTglw Then
+                If isNorth And isWest Then
                     current_cursor = Cursors.SizeNWSE
                     Cursor = Cursors.SizeNWSE
                     move = False
                     resize = True
                     resizeTarget = "NW"
 
-                ElseIf isTglh And isTgle Then
+                ElseIf isNorth And isEast Then
                     current_cursor = Cursors.SizeNESW
                     Me.Cursor = Cursors.SizeNESW
                     move = False
                     resize = True
                     resizeTarget = "NE"
-                ElseIf isTgls And isTgle Then
+                ElseIf isSouth And isEast Then
                     current_cursor = Cursors.SizeNWSE
                     Cursor = Cursors.SizeNWSE
                     move = False
                     resize = True
                     resizeTarget = "SE"
-                ElseIf isTgls And isTglw Then
+                ElseIf isSouth And isWest Then
                     current_cursor = Cursors.SizeNESW
                     Cursor = Cursors.SizeNESW
                     move = False
                     resize = True
                     resizeTarget = "SW"
-                ElseIf isTglh Then
+                ElseIf isNorth Then
                     current_cursor = Cursors.SizeNS
                     Cursor = Cursors.SizeNS
                     move = False
                     resize = True
                     resizeTarget = "N"
-                ElseIf isTglw Then
+                ElseIf isWest Then
                     Me.Cursor = Cursors.SizeWE
                     current_cursor = Cursors.SizeWE
 
                     move = False
                     resize = True
                     resizeTarget = "W"
-                ElseIf isTgle Then
+                ElseIf isEast Then
                     current_cursor = Cursors.SizeWE
                     Cursor = Cursors.SizeWE
                     move = False
                     resize = True
                     resizeTarget = "E"
-                ElseIf isTgls Then
+                ElseIf isSouth Then
                     current_cursor = Cursors.SizeNS
                     Cursor = Cursors.SizeNS
                     move = False
@@ -860,8 +856,8 @@ Public Class InsertControls
                 Dim mousePos = Mouse.GetPosition(Parent)
                 Dim parentCanvas As Canvas = CType(Parent, Canvas)
 
-                Dim x = mousePos.X - xoffset.X
-                Dim y = mousePos.Y - xoffset.Y
+                Dim x = mousePos.X - grabOffset.X
+                Dim y = mousePos.Y - grabOffset.Y
 
                 If x + Me.Width >= parentCanvas.Width - margin_end Then
                     x = parentCanvas.Width - Width - margin_end
