@@ -38,8 +38,7 @@ Public Class TinyBoxes
                 ' Only a tile that is not selected acts as a drop target; the tile being moved is
                 ' always mySelectedPanel.
                 If _selected = False Then
-                    Dim myTinyPosition As New Point()
-                    myTinyPosition = Mouse.GetPosition(Me)
+                    Dim myTinyPosition As Point = Mouse.GetPosition(Me)
                     ' The position is relative to this tile; with Height 200, Y up to 100 is the
                     ' upper half and means a drop above this tile, anything lower a drop below it.
                     If myTinyPosition.Y <= Me.Height / 2 Then
@@ -48,32 +47,31 @@ Public Class TinyBoxes
                         If _myStackParent.Children.IndexOf(Me) = _myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel) + 1 Then
                             Exit Sub
                         End If
-                        Dim italic2TrueOrFalse As Boolean
+                        Dim belowSelection As Boolean
                         If _myStackParent.Children.IndexOf(Me) > _myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel) Then
-                            italic2TrueOrFalse = True
+                            belowSelection = True
                         Else
-                            italic2TrueOrFalse = False
+                            belowSelection = False
                         End If
 
-                        Dim derementativeValueInternalSwap As Integer = 0
-                        If italic2TrueOrFalse = True Then
-                            derementativeValueInternalSwap = 1
+                        Dim indexShift As Integer = 0
+                        If belowSelection = True Then
+                            indexShift = 1
                         Else
-                            derementativeValueInternalSwap = 0
+                            indexShift = 0
                         End If
 
-                        Dim LengakblpaiOnakBtClass1 As New Boxes()
                         ' AllBoxes and Children are kept parallel, so entry i of AllBoxes belongs
                         ' to tile i. Both lists are read at the selected tile's Children index, so
                         ' AllBoxes must be changed before the tile is removed from Children.
-                        LengakblpaiOnakBtClass1 = _myStackParent.AllBoxes(_myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel))
+                        Dim movedBox As Boxes = _myStackParent.AllBoxes(_myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel))
                         _myStackParent.AllBoxes.RemoveAt(_myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel))
                         ' AllBoxes has already lost the selected entry, but IndexOf(Me) is still
                         ' read from the unchanged Children, so a tile below the selection sits one
                         ' higher in Children than in AllBoxes. Subtracting 1 then lands the entry
                         ' just before Me's box: selected at 1, Me at 4, the removal leaves Me's
                         ' box at 3, insert at 4 - 1 = 3.
-                        _myStackParent.AllBoxes.Insert((_myStackParent.Children.IndexOf(Me) - derementativeValueInternalSwap), LengakblpaiOnakBtClass1)
+                        _myStackParent.AllBoxes.Insert((_myStackParent.Children.IndexOf(Me) - indexShift), movedBox)
                         _myStackParent.Children.Remove(_myStackParent.mySelectedPanel)
                         ' IndexOf(Me) is taken after the removal here, so inserting at it places
                         ' the moved tile directly above Me whichever side it came from.
@@ -87,40 +85,39 @@ Public Class TinyBoxes
                         If _myStackParent.Children.IndexOf(Me) = _myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel) - 1 Then
                             Exit Sub
                         End If
-                        Dim italic2TrueOrFalse As Boolean
+                        Dim belowSelection As Boolean
                         If _myStackParent.Children.IndexOf(Me) > _myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel) Then
-                            italic2TrueOrFalse = True
+                            belowSelection = True
                         Else
-                            italic2TrueOrFalse = False
+                            belowSelection = False
                         End If
-                        Dim derementativeValueInternalSwap As Integer = 0
-                        If italic2TrueOrFalse = True Then
-                            derementativeValueInternalSwap = 1
+                        Dim indexShift As Integer = 0
+                        If belowSelection = True Then
+                            indexShift = 1
                         Else
-                            derementativeValueInternalSwap = 1
+                            indexShift = 1
                         End If
                         If _myStackParent.Children.IndexOf(Me) = _myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel) - 1 Then
                             Exit Sub
                         Else
-                            Dim LengakblpaiOnakBtClass1 As New Boxes()
-                            LengakblpaiOnakBtClass1 = _myStackParent.AllBoxes(_myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel))
+                            Dim movedBox As Boxes = _myStackParent.AllBoxes(_myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel))
                             _myStackParent.AllBoxes.RemoveAt(_myStackParent.Children.IndexOf(_myStackParent.mySelectedPanel))
 
-                            If italic2TrueOrFalse = True Then
+                            If belowSelection = True Then
                                 ' Me below the selection: Me's box has already shifted down one in
                                 ' AllBoxes, so the Children index of Me is the slot right after
                                 ' it. Selected at 1, Me at 3: the removal leaves Me's box at 2,
                                 ' insert at 3.
-                                _myStackParent.AllBoxes.Insert((_myStackParent.Children.IndexOf(Me)), LengakblpaiOnakBtClass1)
+                                _myStackParent.AllBoxes.Insert((_myStackParent.Children.IndexOf(Me)), movedBox)
                             Else
                                 ' Me above the selection: the removal does not shift Me's box, so
                                 ' the slot after it is IndexOf(Me) + 1.
-                                _myStackParent.AllBoxes.Insert((_myStackParent.Children.IndexOf(Me) + 1), LengakblpaiOnakBtClass1)
+                                _myStackParent.AllBoxes.Insert((_myStackParent.Children.IndexOf(Me) + 1), movedBox)
                             End If
                             _myStackParent.Children.Remove(_myStackParent.mySelectedPanel)
                             ' After the removal IndexOf(Me) is current, so + 1 puts the moved tile
                             ' directly below Me in both cases.
-                            _myStackParent.Children.Insert(_myStackParent.Children.IndexOf(Me) + derementativeValueInternalSwap, _myStackParent.mySelectedPanel)
+                            _myStackParent.Children.Insert(_myStackParent.Children.IndexOf(Me) + indexShift, _myStackParent.mySelectedPanel)
 
 
                             _myStackParent.setBoxNumber()
@@ -139,8 +136,6 @@ Public Class TinyBoxes
             ' The hover tint (alpha 100 of 255) and its reset on leave skip selected tiles, so
             ' their background stays as set elsewhere.
             If _selected = False Then
-                Dim bc As New ColorConverter()
-                Dim brushConverter As New BrushConverter
                 Background = New SolidColorBrush(Color.FromArgb(100, 30, 144, 255))
             End If
 
@@ -217,7 +212,6 @@ Public Class TinyBoxes
                 Canvas.SetLeft(Me, 70)
                 Canvas.SetTop(Me, 10)
 
-                Dim converthelper As New BrushConverter()
                 BorderBrush = shrink.MainBorderBrush
                 BorderThickness = New Thickness(shrink.MainBorderThickness)
                 CornerRadius = New CornerRadius(shrink.MainBorderRadius)
@@ -237,28 +231,27 @@ Public Class TinyBoxes
 
 
 
-                For Each targetImage In shrink.TextContents
+                For Each targetText In shrink.TextContents
 
-                    Dim myZindex As Integer = targetImage.zIndex
 
                     Try
-                        Dim newImage As New ShrinkedTextContainer()
+                        Dim newText As New ShrinkedTextContainer()
 
 
-                        newImage.setRtf(shrinkFonts(targetImage.my_rtb_child.getRtf()))
-                        newImage.Background = targetImage.Background
+                        newText.setRtf(shrinkFonts(targetText.my_rtb_child.getRtf()))
+                        newText.Background = targetText.Background
 
                         ' Size and position share the 0.35 factor so the layout keeps its
                         ' proportions: a 300 by 100 box at (200, 50) becomes 105 by 35 at (70,
                         ' 17.5).
-                        newImage.Width = targetImage.Width * 0.35
-                        newImage.Height = targetImage.Height * 0.35
-                        newImage.Document.TextAlignment = targetImage.my_rtb_child.Document.TextAlignment
-                        Canvas.SetLeft(newImage, Canvas.GetLeft(targetImage) * 0.35)
-                        Canvas.SetTop(newImage, Canvas.GetTop(targetImage) * 0.35)
+                        newText.Width = targetText.Width * 0.35
+                        newText.Height = targetText.Height * 0.35
+                        newText.Document.TextAlignment = targetText.my_rtb_child.Document.TextAlignment
+                        Canvas.SetLeft(newText, Canvas.GetLeft(targetText) * 0.35)
+                        Canvas.SetTop(newText, Canvas.GetTop(targetText) * 0.35)
 
-                        Panel.SetZIndex(newImage, targetImage.zIndex)
-                        Canvas_internal.Children.Add(newImage)
+                        Panel.SetZIndex(newText, targetText.zIndex)
+                        Canvas_internal.Children.Add(newText)
                     Catch : End Try
                 Next
 
@@ -311,7 +304,6 @@ Public Class TinyBoxes
                 Canvas.SetLeft(Me, 70)
                 Canvas.SetTop(Me, 10)
 
-                Dim converthelper As New BrushConverter()
                 BorderBrush = shrink.MainBorderBrush
                 BorderThickness = New Thickness(shrink.MainBorderThickness)
                 CornerRadius = New CornerRadius(shrink.MainBorderRadius)
@@ -327,15 +319,14 @@ Public Class TinyBoxes
 
                 Canvas_internal.Width = Width
                 Canvas_internal.Height = Height
-                For Each targetImage In shrink.TextContents
+                For Each targetText In shrink.TextContents
 
-                    Dim myZindex As Integer = targetImage.zIndex
 
 
                     Try
 
                         Dim borderThickness As Double = Nothing
-                        borderThickness = targetImage.BorderThickness.Bottom * 0.35
+                        borderThickness = targetText.BorderThickness.Bottom * 0.35
                         ' Rounding up keeps any non-zero border visible: a thickness of 2 scales
                         ' to 0.7 and becomes 1. Only the bottom thickness and the top-right radius
                         ' are used, applied to all sides and corners.
@@ -343,32 +334,32 @@ Public Class TinyBoxes
 
 
                         Dim cornerRadius As Double = Nothing
-                        cornerRadius = targetImage.CornerRadius.TopRight * 0.35
+                        cornerRadius = targetText.CornerRadius.TopRight * 0.35
                         cornerRadius = Math.Ceiling(cornerRadius)
 
-                        Dim BourdeBorder As New Border()
-                        BourdeBorder.BorderThickness = New Thickness(borderThickness)
-                        BourdeBorder.CornerRadius = New CornerRadius(cornerRadius)
-                        BourdeBorder.Background = targetImage.Background
-                        BourdeBorder.Width = targetImage.Width * 0.35
-                        BourdeBorder.Height = targetImage.Height * 0.35
-                        BourdeBorder.BorderBrush = targetImage.BorderBrush
-                        If determineTransparent(BourdeBorder.BorderBrush) Then
-                            BourdeBorder.BorderBrush = Brushes.Transparent
+                        Dim textBorder As New Border()
+                        textBorder.BorderThickness = New Thickness(borderThickness)
+                        textBorder.CornerRadius = New CornerRadius(cornerRadius)
+                        textBorder.Background = targetText.Background
+                        textBorder.Width = targetText.Width * 0.35
+                        textBorder.Height = targetText.Height * 0.35
+                        textBorder.BorderBrush = targetText.BorderBrush
+                        If determineTransparent(textBorder.BorderBrush) Then
+                            textBorder.BorderBrush = Brushes.Transparent
                         End If
-                        Canvas.SetLeft(BourdeBorder, Canvas.GetLeft(targetImage) * 0.35 - 1)
-                        Canvas.SetTop(BourdeBorder, Canvas.GetTop(targetImage) * 0.35 - 2)
-                        Panel.SetZIndex(BourdeBorder, targetImage.zIndex)
+                        Canvas.SetLeft(textBorder, Canvas.GetLeft(targetText) * 0.35 - 1)
+                        Canvas.SetTop(textBorder, Canvas.GetTop(targetText) * 0.35 - 2)
+                        Panel.SetZIndex(textBorder, targetText.zIndex)
 
-                        Dim newImage As New ShrinkedTextContainer()
+                        Dim newText As New ShrinkedTextContainer()
 
-                        newImage.setRtf(shrinkFonts(targetImage.my_rtb_child.getRtf()))
-                        newImage.Background = Brushes.Transparent
+                        newText.setRtf(shrinkFonts(targetText.my_rtb_child.getRtf()))
+                        newText.Background = Brushes.Transparent
 
-                        newImage.Document.TextAlignment = targetImage.my_rtb_child.Document.TextAlignment
-                        BourdeBorder.Child = newImage
+                        newText.Document.TextAlignment = targetText.my_rtb_child.Document.TextAlignment
+                        textBorder.Child = newText
 
-                        Canvas_internal.Children.Add(BourdeBorder)
+                        Canvas_internal.Children.Add(textBorder)
                     Catch : End Try
                 Next
 
