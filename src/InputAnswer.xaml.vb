@@ -81,13 +81,11 @@ Public Class InputAnswer
     End Sub
 
     Private Sub TextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
-        Dim err_catch_point As Integer = 1
         Dim input As TextBox = TryCast(sender, TextBox)
         Try
             ' Empty, non-numeric or out-of-range text makes Parse throw, and point falls back to
             ' 1.
-            err_catch_point = Integer.Parse(input.Text)
-            point = err_catch_point
+            point = Integer.Parse(input.Text)
             errorlabel.Visibility = Visibility.Hidden
         Catch ex As Exception
             errorlabel.Visibility = Visibility.Visible
@@ -101,7 +99,7 @@ Public Class InputAnswer
     ''' <summary>
     ''' Wired to PreviewKeyUp, so the text already contains the key just typed.
     ''' </summary>
-    Private Sub TextBox_PreviewKeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub Answer_input_PreviewKeyUp(sender As Object, e As KeyEventArgs)
         Dim input As TextBox = TryCast(sender, TextBox)
         answer = input.Text
         If answer = "" Then
@@ -141,21 +139,21 @@ Public Class InputAnswer
     End Sub
 
     Function IAvalue() As InputAnswerBackend
-        Dim IA_ As New InputAnswerBackend
+        Dim IA As New InputAnswerBackend
         ' This literal must stay identical to the placeholder set above; only an exact match is
         ' saved as an empty question.
         If QuestionContainer.my_rtb_child.getRtf() = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\fnil\fcharset0 Segoe UI;}}
 {\colortbl ;\red0\green0\blue0;}
 {\*\generator Msftedit 5.41.21.2510;}\viewkind4\uc1\pard\cf1\lang1033\f0\fs30 Click here to add question\par
 }" Then
-            IA_.questionString = ""
+            IA.questionString = ""
         Else
-            IA_.questionString = QuestionContainer.my_rtb_child.getRtf()
+            IA.questionString = QuestionContainer.my_rtb_child.getRtf()
         End If
-        IA_.answerString = answer
-        IA_.points = point
+        IA.answerString = answer
+        IA.points = point
 
-        Return IA_
+        Return IA
     End Function
     Private Sub Answer_input_TextChanged(sender As Object, e As TextChangedEventArgs) Handles answer_input.TextChanged
 

@@ -96,11 +96,9 @@ Public Class MultipleChoice
     End Sub
 
     Private Sub TextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
-        Dim err_catch_point As Integer = 1
         Dim input As TextBox = TryCast(sender, TextBox)
         Try
-            err_catch_point = Integer.Parse(input.Text)
-            point = err_catch_point
+            point = Integer.Parse(input.Text)
             errorlabel.Visibility = Visibility.Hidden
         Catch ex As Exception
             errorlabel.Visibility = Visibility.Visible
@@ -192,9 +190,9 @@ Public Class MultipleChoice
         Dim overwriteIndex As Integer = 0
         ' Uses the first matching choice; with no match index 0 stays, and an empty flow makes
         ' flow.Children(0) throw.
-        For Each choicesTring As String In choiceStringList
-            If choicesTring = answerstring Then
-                overwriteIndex = choiceStringList.IndexOf(choicesTring)
+        For Each choice As String In choiceStringList
+            If choice = answerstring Then
+                overwriteIndex = choiceStringList.IndexOf(choice)
                 Exit For
             End If
         Next
@@ -270,25 +268,25 @@ Public Class MultipleChoice
     End Sub
 
     Function MCValue() As MultipleChoiceBackEnd
-        Dim mc_ As New MultipleChoiceBackEnd
+        Dim mc As New MultipleChoiceBackEnd
         ' This literal must match the placeholder exactly; only then is the question saved as
         ' empty.
         If QuestionContainer.my_rtb_child.getRtf() = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\fnil\fcharset0 Segoe UI;}}
 {\colortbl ;\red0\green0\blue0;}
 {\*\generator Msftedit 5.41.21.2510;}\viewkind4\uc1\pard\cf1\lang1033\f0\fs30 Click here to add question\par
 }" Then
-            mc_.questionString = ""
+            mc.questionString = ""
         Else
-            mc_.questionString = QuestionContainer.my_rtb_child.getRtf()
+            mc.questionString = QuestionContainer.my_rtb_child.getRtf()
         End If
-        mc_.answerString = answerstring
-        mc_.points = point
-        mc_.answer = answer
+        mc.answerString = answerstring
+        mc.points = point
+        mc.answer = answer
 
         ' The same List instance is handed out, not a copy, so later add, shuffle or remove calls
         ' change the returned object too.
-        mc_.choiceStringList = choiceStringList
+        mc.choiceStringList = choiceStringList
 
-        Return mc_
+        Return mc
     End Function
 End Class

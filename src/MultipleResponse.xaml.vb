@@ -57,11 +57,9 @@ Public Class MultipleResponse
         End If
     End Sub
     Private Sub TextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
-        Dim p As Integer = 1
         Dim t As TextBox = TryCast(sender, TextBox)
         Try
-            p = Integer.Parse(t.Text)
-            point = p
+            point = Integer.Parse(t.Text)
             errorlabel.Visibility = Visibility.Hidden
 
         Catch ex As Exception
@@ -131,9 +129,9 @@ Public Class MultipleResponse
     Public Sub shuffle()
         flow.Children.Clear()
 
-        Dim ListRandomizer As New ListRandomizer(choiceStringList)
+        Dim randomizer As New ListRandomizer(choiceStringList)
         Dim ranList As List(Of String)
-        ranList = ListRandomizer.randomize()
+        ranList = randomizer.randomize()
         ' Cleared only after randomize has returned, since addSelectionWithValue appends each
         ' choice back.
         choiceStringList.Clear()
@@ -215,12 +213,7 @@ Public Class MultipleResponse
         Dim r As New List(Of MultipleResponseBackend.response)
         ' Each choice's checked flag comes from matching its text against answersList.
         For Each ch As String In choiceStringList
-            Dim reschk As Boolean = False
-            Dim resstr As String = ""
-            reschk = checkifexist(ch)
-            resstr = ch
-            Dim res As New MultipleResponseBackend.response(resstr, reschk)
-            r.Add(res)
+            r.Add(New MultipleResponseBackend.response(ch, checkifexist(ch)))
         Next
         mr.choiceStringList = r
 

@@ -73,8 +73,8 @@ Public Class TrueOrFalse
     End Sub
 
     Public Sub loadTF(tf As TrueOrFalseBackEnd)
-        Dim quez As String = tf.questionString
-        If quez = "" Then
+        Dim questionRtf As String = tf.questionString
+        If questionRtf = "" Then
             QuestionContainer.my_rtb_child.setRtf("{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\fnil\fcharset0 Segoe UI;}}
 {\colortbl ;\red0\green0\blue0;}
 {\*\generator Msftedit 5.41.21.2510;}\viewkind4\uc1\pard\cf1\lang1033\f0\fs30 Click here to add question\par
@@ -84,7 +84,7 @@ Public Class TrueOrFalse
             ' Marks the question as already edited so the next click does not wipe the loaded
             ' text.
             clear = 1
-            QuestionContainer.my_rtb_child.setRtf(quez)
+            QuestionContainer.my_rtb_child.setRtf(questionRtf)
         End If
 
         If tf.answerString = "" Then
@@ -142,11 +142,9 @@ Public Class TrueOrFalse
     ''' negative values are kept.
     ''' </summary>
     Private Sub TextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
-        Dim p As Integer = 1
         Dim t As TextBox = TryCast(sender, TextBox)
         Try
-            p = Integer.Parse(t.Text)
-            point = p
+            point = Integer.Parse(t.Text)
             errorlabel.Visibility = Visibility.Hidden
 
         Catch ex As Exception

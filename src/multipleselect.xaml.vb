@@ -12,7 +12,7 @@ Public Class MultipleSelect
     Public parentMr As MultipleResponse
     Public myparentstackpanel As StackPanel
     Public checkState = False
-    Private Sub RichTextBox_PreviewKeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub Select_string_PreviewKeyUp(sender As Object, e As KeyEventArgs)
         Try
             Dim pe As TextBox = TryCast(sender, TextBox)
             If checkState = True Then
@@ -45,7 +45,7 @@ Public Class MultipleSelect
     Private Sub Select_string_GotFocus(sender As Object, e As RoutedEventArgs)
     End Sub
 
-    Private Sub selfDesctruct()
+    Private Sub selfDestruct()
         ' The index comes from this control's position, so it must be read before the control
         ' leaves the panel.
         parentMr.choiceStringList.RemoveAt(myparentstackpanel.Children.IndexOf(Me))
@@ -56,7 +56,7 @@ Public Class MultipleSelect
 
     End Sub
     Private Sub Button_Click(sender As Object, e As RoutedEventArgs)
-        selfDesctruct()
+        selfDestruct()
     End Sub
 
     ''' <summary>

@@ -52,7 +52,7 @@ Public Class singleSelectItem
 
 
     End Sub
-    Private Sub RichTextBox_PreviewKeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub Select_string_PreviewKeyUp(sender As Object, e As KeyEventArgs)
         Try
             Dim pe As TextBox = TryCast(sender, TextBox)
             choiceString = pe.Text
@@ -71,10 +71,10 @@ Public Class singleSelectItem
 
     Private Sub Select_string_GotFocus(sender As Object, e As RoutedEventArgs)
         If clear = 0 Then
-            Dim loopString = TryCast(sender, TextBox)
+            Dim choiceBox = TryCast(sender, TextBox)
 
-            loopString.Text = ""
-            loopString.Foreground = Brushes.Black
+            choiceBox.Text = ""
+            choiceBox.Foreground = Brushes.Black
             clear = 1
 
         End If
