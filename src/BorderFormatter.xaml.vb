@@ -79,7 +79,7 @@ Public Class BorderFormatter
     ''' This runs on every close, even without a change, so picking More Colors again reopens the
     ''' dialog.
     ''' </summary>
-    Private Sub FontHighlighter_SelectionChanged(sender As Object, e As EventArgs)
+    Private Sub ContainerBorderFormatter_DropDownClosed(sender As Object, e As EventArgs)
 
         Dim cb As ComboBox = CType(sender, ComboBox)
 

@@ -32,29 +32,29 @@ Public Class ContainerFormatter
 
         For Each prop As PropertyInfo In propInfoList
             If Not prop.Name Is "Transparent" Then
-                Dim loopVar As New colText
-                Dim loopText As String = prop.Name
+                Dim cText As New colText
+                Dim textName As String = prop.Name
                 If prop.Name = "Transparent" Then
-                    loopText = "None"
+                    textName = "None"
                 End If
                 ' ColName1 is bound to the swatch Background in the item template, so the colour
                 ' name must be one WPF can turn into a brush.
-                loopVar.ColName1 = prop.Name
-                loopVar.ColName2 = prop.Name
-                loopVar.ColName3 = prop.Name
-                loopVar.ColName4 = prop.Name
-                loopVar.ColText = loopText
-                loopVar.ColExample = "Abcd"
-                colList.Add(loopVar)
+                cText.ColName1 = prop.Name
+                cText.ColName2 = prop.Name
+                cText.ColName3 = prop.Name
+                cText.ColName4 = prop.Name
+                cText.ColText = textName
+                cText.ColExample = "Abcd"
+                colList.Add(cText)
             End If
 
         Next
         ' This extra entry must stay last, because selecting index Count - 1 opens the colour
         ' dialog. Its swatch is Transparent.
-        Dim loopVar2 As New colText
-        loopVar2.ColName1 = "Transparent"
-        loopVar2.ColText = "More Colors"
-        colList.Add(loopVar2)
+        Dim moreColor As New colText
+        moreColor.ColName1 = "Transparent"
+        moreColor.ColText = "More Colors"
+        colList.Add(moreColor)
         ContainerBackgroundFormatter.ItemsSource = colList
 
         ContainerBackgroundFormatter.SelectedIndex = 0
@@ -66,16 +66,16 @@ Public Class ContainerFormatter
     ''' This handler is wired to DropDownClosed, so it runs on every close, even when the same item
     ''' is picked again. That lets "More Colors" reopen the dialog.
     ''' </summary>
-    Private Sub FontHighlighter_SelectionChanged(sender As Object, e As EventArgs)
+    Private Sub ContainerBackgroundFormatter_DropDownClosed(sender As Object, e As EventArgs)
         Dim cmbx As ComboBox = DirectCast(sender, ComboBox)
 
         Dim bc As BrushConverter = New BrushConverter()
         If cmbx.SelectedIndex = colList.Count - 1 Then
 
-            Dim loopDialog As New Forms.ColorDialog()
+            Dim colorDialog As New Forms.ColorDialog()
             ' Cancelling the dialog leaves the background unchanged.
-            If loopDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                targetContainer.Background = bc.ConvertFrom(ToHex(loopDialog.Color))
+            If colorDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                targetContainer.Background = bc.ConvertFrom(ToHex(colorDialog.Color))
             End If
 
         Else

@@ -25,9 +25,7 @@ Public Class ContainerImageHandler
             Dim dr As DialogResult = targetOfd.ShowDialog
             If (dr = DialogResult.OK) Then
                 Dim ib As ImageBrush = New ImageBrush
-                Dim tempBi As BitmapImage = DirectCast(System.Windows.Application.Current.MainWindow, MainForm).loadResourceImage(targetOfd.FileName)
-                ib.ImageSource = tempBi
-                Dim cVt As Base64Converter.imageConversion = New Base64Converter.imageConversion
+                ib.ImageSource = DirectCast(System.Windows.Application.Current.MainWindow, MainForm).loadResourceImage(targetOfd.FileName)
                 ' Fill stretches the image to the container's bounds without keeping its aspect
                 ' ratio.
                 ib.Stretch = Stretch.Fill

@@ -63,7 +63,7 @@ Public Class FontHighlight
     ''' <summary>
     ''' Wired to DropDownClosed, so it runs on every close, even when the choice has not changed.
     ''' </summary>
-    Private Sub FontHighlighter_SelectionChanged(sender As Object, e As EventArgs)
+    Private Sub FontHighlighter_DropDownClosed(sender As Object, e As EventArgs)
         Dim targetFontHighlighter As System.Windows.Controls.ComboBox = DirectCast(sender, System.Windows.Controls.ComboBox)
         Dim converter As BrushConverter = New BrushConverter
         If (targetFontHighlighter.SelectedIndex = (colList.Count - 1)) Then
