@@ -17,8 +17,7 @@ Public Class Base64Converter
                     ' ToArray copies the whole buffer whatever the stream position is after Save.
                     Dim imageBytes As Byte() = m.ToArray()
 
-                    Dim uu As String = Convert.ToBase64String(imageBytes)
-                    Return uu
+                    Return Convert.ToBase64String(imageBytes)
                 End Using
             Else
                 Using m As New MemoryStream
@@ -27,8 +26,7 @@ Public Class Base64Converter
                     je.Save(m)
                     Dim imageBytes As Byte() = m.ToArray()
 
-                    Dim uu As String = Convert.ToBase64String(imageBytes)
-                    Return uu
+                    Return Convert.ToBase64String(imageBytes)
                 End Using
             End If
 

@@ -227,7 +227,6 @@ Public Class HTMLConverter
                 ' the out-of-range Substring is caught and the word runs to the end of the string.
                 Dim sum = countChar("\", RTF)
                 If sum > 1 Then
-                    Dim flg = False
                     ' A word ends only at the next backslash or space. Punctuation or a line break
                     ' written right after a control word therefore stays part of it, and the word
                     ' no longer equals the exact names tested below.
@@ -322,7 +321,6 @@ Public Class HTMLConverter
                     Dim num As Object = parser(targetLine)
                     If num <> 0 Then
                         Try
-                            num = num
                             ' Highlight N takes colors1(N + 1), so "\highlight1" uses the second
                             ' listed colour. An index out of range gives transparent.
                             backColor = colors1(num + 1)
@@ -342,7 +340,6 @@ Public Class HTMLConverter
                     Dim num As Integer = parser(targetLine)
                     If num <> 0 Then
                         Try
-                            num = num
                             ' Colour N takes colors1(N + 1) here, so "\c1" uses the second listed
                             ' colour. "\c0" takes colors1(0), which is black.
                             color = colors1(num + 1)
@@ -743,7 +740,6 @@ Public Class HTMLConverter
                 Dim tmp As Integer = 1
                 Dim sum = countChar("\", RTF)
                 If sum > 1 Then
-                    Dim flg = False
                     While RTF.Substring(TMPEndInd + 1, 1) <> "\" And RTF.Substring(TMPEndInd + 1, 1) <> " "
                         tmp = tmp + 1
                         TMPEndInd = TMPEndInd + 1
@@ -837,7 +833,6 @@ Public Class HTMLConverter
                     Dim num As Object = parser(targetLine)
                     If num <> 0 Then
                         Try
-                            num = num
                             backColor = colors1(num)
                         Catch ex As Exception
                             backColor = "transparent"
@@ -854,7 +849,6 @@ Public Class HTMLConverter
                     Dim num As Integer = parser(targetLine)
                     If num <> 0 Then
                         Try
-                            num = num
                             color = colors1(num)
                         Catch
                             color = "rgb(0,0,0)"
@@ -1019,7 +1013,6 @@ Public Class HTMLConverter
                 Try
 
 
-                    Dim BrushCon As New System.Windows.Media.ColorConverter
                     Dim CM As Color = System.Windows.Media.ColorConverter.ConvertFromString(col)
                     Dim tmps As String
                     tmps = "rgba(" + CM.R.ToString + "," + CM.G.ToString + "," + CM.B.ToString + "," + (CM.A / 255).ToString(Globalization.CultureInfo.InvariantCulture) + ")"
@@ -1088,7 +1081,6 @@ Public Class HTMLConverter
                     inlineSTYLEs = inlineSTYLEs + "background-color:" + tmps + ";"
                 ElseIf target.backgroundType = "Image" Then
                     '背景色が画像の場合
-                    Dim tmps As Brush = target.MainBackColor
                     ' The URL is the image source's string form, the file URI it was loaded from.
                     inlineSTYLEs = inlineSTYLEs + "background-image: url(" + target.MainBorderBackgroundImage.ImageSource.ToString + ");" + "background-size:100% 100%;background-repeat:no-repeat;"
                 End If

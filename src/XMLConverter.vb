@@ -74,9 +74,7 @@ Public Class XMLConverter
         Dim xdoc As XmlDocument = New XmlDocument()
         xdoc.LoadXml(xmlString)
 
-        Dim br As InsertControls.ImageContainer = TryCast(target, InsertControls.ImageContainer)
-
-        If br IsNot Nothing Then
+        If target IsNot Nothing Then
 
 
             Dim backgroundImage As System.Windows.Media.ImageBrush = TryCast(target.Background, ImageBrush)
@@ -170,7 +168,7 @@ Public Class XMLConverter
         End If
 
         ' Create a XMLdoc from string
-        Dim ibb As InsertControls.ImageContainer = New InsertControls.ImageContainer()
+        Dim finalContainer As InsertControls.ImageContainer = New InsertControls.ImageContainer()
         Dim doc As XmlDocument = New XmlDocument()
         doc.LoadXml(newXML)
         ' SelectSingleNode returns Nothing for a missing element, so all nine elements must be
@@ -191,33 +189,31 @@ Public Class XMLConverter
         Dim imageConverter As System.Windows.Media.ImageSourceConverter = New ImageSourceConverter
         Dim thickness As System.Windows.ThicknessConverter = New ThicknessConverter
         Dim borderradius As System.Windows.CornerRadiusConverter = New CornerRadiusConverter
-        Dim colorSource As System.Windows.Media.BrushConverter
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         ' Now we must figure out a way of converting these strings into the desired attributes
 
         backgroundImage.ImageSource = imageConverter.ConvertFromString(sFilePath)
-        ibb.Background = backgroundImage
+        finalContainer.Background = backgroundImage
         ' ZIndex must be a whole number within Integer range.
-        ibb.zIndex = Integer.Parse(sZIndex)
-        ibb.Width = Double.Parse(swidth)
-        ibb.Height = Double.Parse(sHeight)
-        Windows.Controls.Canvas.SetLeft(ibb, Double.Parse(sPositionx))
-        Windows.Controls.Canvas.SetTop(ibb, Double.Parse(sPositiony))
-        ibb.BorderThickness = thickness.ConvertFromString(sBorderThickness)
-        ibb.CornerRadius = borderradius.ConvertFromString(sBorderRadius)
+        finalContainer.zIndex = Integer.Parse(sZIndex)
+        finalContainer.Width = Double.Parse(swidth)
+        finalContainer.Height = Double.Parse(sHeight)
+        Windows.Controls.Canvas.SetLeft(finalContainer, Double.Parse(sPositionx))
+        Windows.Controls.Canvas.SetTop(finalContainer, Double.Parse(sPositiony))
+        finalContainer.BorderThickness = thickness.ConvertFromString(sBorderThickness)
+        finalContainer.CornerRadius = borderradius.ConvertFromString(sBorderRadius)
 
         ' "#00FFFFFF" is the marker the converters write in place of a colour for a dotted border,
         ' so an exact, case-sensitive match rebuilds the dotted brush instead of a solid one. A
         ' real border colour of transparent white also serialises to this string and so comes back
         ' dotted.
         If sBorderColor = "#00FFFFFF" Then
-            dotted(ibb)
+            dotted(finalContainer)
         Else
-            ibb.BorderBrush = New SolidColorBrush(Media.ColorConverter.ConvertFromString(sBorderColor))
+            finalContainer.BorderBrush = New SolidColorBrush(Media.ColorConverter.ConvertFromString(sBorderColor))
         End If
 
-        Return ibb
+        Return finalContainer
 
 
     End Function
@@ -233,7 +229,6 @@ Public Class XMLConverter
         xdoc.LoadXml(sXml)
         Dim thickness As System.Windows.ThicknessConverter = New ThicknessConverter
         Dim borderradius As System.Windows.CornerRadiusConverter = New CornerRadiusConverter
-        Dim colorSource As System.Windows.Media.BrushConverter
 
         'Convert the RTF
 
@@ -335,8 +330,6 @@ Public Class XMLConverter
         ' Setup Converters
         Dim thickness As System.Windows.ThicknessConverter = New ThicknessConverter
         Dim borderradius As System.Windows.CornerRadiusConverter = New CornerRadiusConverter
-        Dim colorSource As System.Windows.Media.BrushConverter
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         ' The saved RTF text goes back through setRtf, the counterpart of the getRtf call used
         ' when saving.
@@ -451,7 +444,6 @@ Public Class XMLConverter
         ' This section will convert the given XML output into an information box
 
         Dim infoBoxBackend As InformationBox = New InformationBox
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         Dim xmlDoc As XmlDocument = New XmlDocument
         ' A complete document loads directly. If loading fails, for example when the text is
@@ -581,7 +573,6 @@ Public Class XMLConverter
         ' This section will convert the given XML output into a true or false box
 
         Dim trueOrFalseBackend As TrueOrFalseBackEnd = New TrueOrFalseBackEnd
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         Dim xmlDoc As XmlDocument = New XmlDocument
         Try
@@ -660,7 +651,6 @@ Public Class XMLConverter
         ' This section will convert the given XML output into a multiple choice box
 
         Dim multipleChoice As MultipleChoiceBackEnd = New MultipleChoiceBackEnd
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         Dim xmlDoc As XmlDocument = New XmlDocument
         Try
@@ -753,7 +743,6 @@ Public Class XMLConverter
         ' This section will convert the given XML output into a multiple response box
 
         Dim multipleResponseBackend As MultipleResponseBackend = New MultipleResponseBackend
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         Dim xmlDoc As XmlDocument = New XmlDocument
         Try
@@ -867,7 +856,6 @@ Public Class XMLConverter
         ' This section will convert the given XML output into an input answer box
 
         Dim inputAnswerBackend As InputAnswerBackend = New InputAnswerBackend
-        Dim colorConverter As System.Windows.Media.ColorConverter = New Media.ColorConverter()
 
         Dim xmlDoc As XmlDocument = New XmlDocument
         Try
