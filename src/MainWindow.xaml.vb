@@ -9,8 +9,6 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
-Imports CefSharp.Wpf
-Imports CefSharp
 
 
 <Serializable>
@@ -181,13 +179,11 @@ bc.ConvertFromString("White")
             ' The back end goes first, so the newest entry in AllBoxes is the one this thumbnail
             ' wraps and both lists grow at the same index.
             createBackEndInformationBox()
-            Dim stackIndex As Integer
             Dim targetTinyInfoBox As New TinyBoxes.TinyInfo(AllBoxes(AllBoxes.Count - 1))
             targetTinyInfoBox.myStackParent = Me
             targetTinyInfoBox._parent_selected_child = mySelectedPanel
             Me.Children.Add(targetTinyInfoBox)
             targetTinyInfoBox.setNumber()
-            stackIndex = Me.Children.IndexOf(targetTinyInfoBox)
 
         End Sub
         ''' <summary>
@@ -387,8 +383,8 @@ bc.ConvertFromString("White")
     Private Sub initialize_backend()
         ' True when another copy of this executable is running. Only a lone instance wipes
         ' Backend, since other instances keep their working folders under it.
-        Dim running_process_count As Boolean = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(Reflection.Assembly.GetEntryAssembly().Location)).Count > 1
-        If Not running_process_count AndAlso Directory.Exists("Backend") Then
+        Dim other_instance_running As Boolean = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(Reflection.Assembly.GetEntryAssembly().Location)).Count > 1
+        If Not other_instance_running AndAlso Directory.Exists("Backend") Then
             Directory.Delete("Backend", True)
         End If
         ' All paths here are relative to the current directory, not main_directory. "Frontend" and
@@ -482,11 +478,11 @@ bc.ConvertFromString("White")
             Dim cursorY As Double = e.GetPosition(flow).Y
             Dim boundary As Double = 60
             Dim speed As Double = 0.4
-            Dim ssv = orientation_scroll.VerticalOffset
+            Dim scrollOffset = orientation_scroll.VerticalOffset
 
 
-            If (cursorY - ssv) < boundary Then
-                If ((cursorY - ssv) < 20) Then
+            If (cursorY - scrollOffset) < boundary Then
+                If ((cursorY - scrollOffset) < 20) Then
                     Dim adjustedSpeed As Double = speed + 0.3
                     orientation_scroll.ScrollToVerticalOffset(orientation_scroll.VerticalOffset - adjustedSpeed)
 
@@ -494,8 +490,8 @@ bc.ConvertFromString("White")
                     orientation_scroll.ScrollToVerticalOffset(orientation_scroll.VerticalOffset - speed)
                 End If
 
-            ElseIf (cursorY - ssv) > (orientation_scroll.ActualHeight - boundary) Then
-                If ((cursorY - ssv) > (orientation_scroll.ActualHeight - 20)) Then
+            ElseIf (cursorY - scrollOffset) > (orientation_scroll.ActualHeight - boundary) Then
+                If ((cursorY - scrollOffset) > (orientation_scroll.ActualHeight - 20)) Then
                     Dim adjustedSpeed As Double = speed + 0.3
                     orientation_scroll.ScrollToVerticalOffset(orientation_scroll.VerticalOffset + adjustedSpeed)
 
@@ -822,7 +818,6 @@ bc.ConvertFromString("White")
     Private Sub loadInfoBox(ByVal boxRead As InformationBox)
 
         Totalclear()
-        Dim bc As New BrushConverter
         main_editor_border.BorderBrush = boxRead.MainBorderBrush
         main_editor_border.BorderThickness = New Thickness(boxRead.MainBorderThickness)
         main_editor_border.CornerRadius = New CornerRadius(boxRead.MainBorderRadius)
@@ -944,8 +939,8 @@ bc.ConvertFromString("White")
     Private Sub pasteContainer(sender As MenuItem, e As RoutedEventArgs)
         Dim myConverter As New XMLConverter()
         If System.Windows.Clipboard.ContainsData("TextContainer") Then
-            Dim myteste As Object = System.Windows.Clipboard.GetData("TextContainer")
-            Dim targetTextContainer As InsertControls.TextContainer = myConverter.parseTextContainer(myteste, True)
+            Dim textXml As Object = System.Windows.Clipboard.GetData("TextContainer")
+            Dim targetTextContainer As InsertControls.TextContainer = myConverter.parseTextContainer(textXml, True)
             If Not targetTextContainer Is Nothing Then
                 Dim child As New InsertControls.TextContainer
 
@@ -982,9 +977,9 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 main_editor_canvas.Children.Add(child)
             End If
         ElseIf System.Windows.Clipboard.ContainsData("ImageContainer") Then
-            Dim myImage As Object = System.Windows.Clipboard.GetData("ImageContainer")
-            Dim targetTextContainer As InsertControls.ImageContainer = myConverter.parseImageContainer(myImage, True)
-            If Not targetTextContainer Is Nothing Then
+            Dim imageXml As Object = System.Windows.Clipboard.GetData("ImageContainer")
+            Dim targetImageContainer As InsertControls.ImageContainer = myConverter.parseImageContainer(imageXml, True)
+            If Not targetImageContainer Is Nothing Then
 
                 Dim child As New InsertControls.ImageContainer
 
@@ -1000,22 +995,21 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 AddHandler child.PreviewMouseRightButtonDown, AddressOf setTargetElement
                 AddHandler child.PreviewMouseLeftButtonDown, AddressOf setTargetElement
                 AddHandler child.PreviewMouseUp, AddressOf setTargetImage
-                Dim bd = New BrushConverter
 
 
-                If targetTextContainer.BorderBrush Is Nothing Then
+                If targetImageContainer.BorderBrush Is Nothing Then
 
                     System.Console.WriteLine("Hello")
                 End If
-                child.BorderBrush = targetTextContainer.BorderBrush
-                child.Background = targetTextContainer.Background
+                child.BorderBrush = targetImageContainer.BorderBrush
+                child.Background = targetImageContainer.Background
 
 
-                child.Width = targetTextContainer.Width
-                child.Height = targetTextContainer.Height
+                child.Width = targetImageContainer.Width
+                child.Height = targetImageContainer.Height
 
-                Canvas.SetLeft(child, Canvas.GetLeft(targetTextContainer))
-                Canvas.SetTop(child, Canvas.GetTop(targetTextContainer))
+                Canvas.SetLeft(child, Canvas.GetLeft(targetImageContainer))
+                Canvas.SetTop(child, Canvas.GetTop(targetImageContainer))
 
 
                 main_editor_canvas.Children.Add(child)
@@ -1086,24 +1080,24 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         Dim targetBox As TinyBoxes.TinyBox = flow.mySelectedPanel
 
         'get the next selected panel
-        Dim myTotal As Integer = 0
+        Dim nextIndex As Integer = 0
         If flow.Children.IndexOf(targetBox) = 0 Then
-            myTotal = 1
+            nextIndex = 1
         Else
             If flow.Children.IndexOf(targetBox) = flow.Children.Count - 1 Then
-                myTotal = flow.Children.IndexOf(targetBox) - 1
+                nextIndex = flow.Children.IndexOf(targetBox) - 1
             Else
-                myTotal = flow.Children.IndexOf(targetBox) + 1
+                nextIndex = flow.Children.IndexOf(targetBox) + 1
             End If
         End If
         Try
-            Dim newTargetBox As TinyBoxes.TinyBox = TryCast(flow.Children(myTotal), TinyBoxes.TinyBox)
+            Dim newTargetBox As TinyBoxes.TinyBox = TryCast(flow.Children(nextIndex), TinyBoxes.TinyBox)
             flow.mySelectedPanel = newTargetBox
             newTargetBox.Background = Brushes.DodgerBlue
             newTargetBox._selected = True
             ' loadBox reads flow.selected_box, so it is set just before the call.
-            flow.selected_box = flow.AllBoxes(myTotal)
-            loadBox(flow.AllBoxes(myTotal))
+            flow.selected_box = flow.AllBoxes(nextIndex)
+            loadBox(flow.AllBoxes(nextIndex))
         Catch ex As Exception
 
         End Try
@@ -1123,12 +1117,12 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     Public Sub copyBox(sender As MenuItem, e As RoutedEventArgs)
         Dim targetBox As TinyBoxes.TinyBox = flow.mySelectedPanel
         Dim xmlStuff As New XMLConverter
-        Dim totality = 0
+        Dim boxKind = 0
         Try
             Dim info As TinyBoxes.TinyInfo = TryCast(targetBox, TinyBoxes.TinyInfo)
 
             If info IsNot Nothing Then
-                totality = 0
+                boxKind = 0
             End If
         Catch ex As Exception
 
@@ -1137,7 +1131,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
             Dim _tf As TinyBoxes.tiny_true_or_false = TryCast(targetBox, TinyBoxes.tiny_true_or_false)
 
             If _tf IsNot Nothing Then
-                totality = 1
+                boxKind = 1
             End If
         Catch ex As Exception
 
@@ -1146,7 +1140,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
             Dim mc As TinyBoxes.tiny_multiple_choice = TryCast(targetBox, TinyBoxes.tiny_multiple_choice)
 
             If mc IsNot Nothing Then
-                totality = 2
+                boxKind = 2
             End If
         Catch ex As Exception
 
@@ -1155,7 +1149,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
             Dim mr As TinyBoxes.tiny_multiple_response = TryCast(targetBox, TinyBoxes.tiny_multiple_response)
 
             If mr IsNot Nothing Then
-                totality = 3
+                boxKind = 3
             End If
         Catch ex As Exception
 
@@ -1164,28 +1158,28 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
             Dim ia As TinyBoxes.tiny_input_answer = TryCast(targetBox, TinyBoxes.tiny_input_answer)
 
             If ia IsNot Nothing Then
-                totality = 4
+                boxKind = 4
             End If
         Catch ex As Exception
 
         End Try
 
-        If totality = 0 Then
+        If boxKind = 0 Then
 
             ' The XML goes on the clipboard under "Box"; pasteBox reads its BoxType element to
             ' pick a parser.
             Dim temp = xmlStuff.convertInformationBoxToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
-        ElseIf totality = 1 Then
+        ElseIf boxKind = 1 Then
             Dim temp = xmlStuff.convertTrueOrFalseToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
-        ElseIf totality = 2 Then
+        ElseIf boxKind = 2 Then
             Dim temp = xmlStuff.convertMultipleChoiceToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
-        ElseIf totality = 3 Then
+        ElseIf boxKind = 3 Then
             Dim temp = xmlStuff.convertMultipleResponseToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
-        ElseIf totality = 4 Then
+        ElseIf boxKind = 4 Then
             Dim temp = xmlStuff.convertInputAnswerToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
 
@@ -1200,13 +1194,13 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
         Dim myConverter As New XMLConverter()
         If System.Windows.Clipboard.ContainsData("Box") Then
-            Dim myteste As Object = System.Windows.Clipboard.GetData("Box")
+            Dim boxXml As Object = System.Windows.Clipboard.GetData("Box")
             Console.WriteLine(System.Windows.Clipboard.GetData("Box"))
-            Dim tempo As XmlDocument = New XmlDocument()
-            tempo.LoadXml(myteste)
-            Dim boxNameKnow As String
-            boxNameKnow = tempo.GetElementsByTagName("BoxType")(0).InnerText
-            If boxNameKnow = "InformationBox" Then
+            Dim boxDoc As XmlDocument = New XmlDocument()
+            boxDoc.LoadXml(boxXml)
+            Dim boxTypeName As String
+            boxTypeName = boxDoc.GetElementsByTagName("BoxType")(0).InnerText
+            If boxTypeName = "InformationBox" Then
                 Dim targetInformationBox As InformationBox = myConverter.parseInformationBox(System.Windows.Clipboard.GetData("Box"))
                 flow.AllBoxes.Add(targetInformationBox)
 
@@ -1220,7 +1214,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 Dim myCM As ContextMenu = TryCast(Me.FindResource("BoxContainerMenuStrip"), ContextMenu)
                 targetTinyBox.ContextMenu = myCM
 
-            ElseIf boxNameKnow = "TrueOrFalse" Then
+            ElseIf boxTypeName = "TrueOrFalse" Then
 
                 Dim targetTrueOrFalse As TrueOrFalseBackEnd = myConverter.parseTrueOrFalseBox(System.Windows.Clipboard.GetData("Box"))
                 flow.AllBoxes.Add(targetTrueOrFalse)
@@ -1236,7 +1230,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 targetTinyBox.ContextMenu = myCM
 
 
-            ElseIf boxNameKnow = "MultipleChoice" Then
+            ElseIf boxTypeName = "MultipleChoice" Then
                 Dim targetMultipleChoice As MultipleChoiceBackEnd = CType(myConverter.parseMultipleChoice(System.Windows.Clipboard.GetData("Box")), MultipleChoiceBackEnd)
                 flow.AllBoxes.Add(targetMultipleChoice)
                 Dim targetTinyBox As New TinyBoxes.tiny_multiple_choice
@@ -1250,7 +1244,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 targetTinyBox.ContextMenu = myCM
 
 
-            ElseIf boxNameKnow = "MultipleResponse" Then
+            ElseIf boxTypeName = "MultipleResponse" Then
                 Dim targetMultipleResponse As MultipleResponseBackend =
                     CType(myConverter.parseMultipleResponse(System.Windows.Clipboard.GetData("Box")), MultipleResponseBackend)
                 flow.AllBoxes.Add(targetMultipleResponse)
@@ -1265,7 +1259,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 targetTinyBox.ContextMenu = myCM
 
 
-            ElseIf boxNameKnow = "InputAnswer" Then
+            ElseIf boxTypeName = "InputAnswer" Then
                 Dim targetInputAnswer As InputAnswerBackend = myConverter.parseInputAnswerBox(System.Windows.Clipboard.GetData("Box"))
                 flow.AllBoxes.Add(targetInputAnswer)
                 Dim targetTinyBox As New TinyBoxes.tiny_input_answer
@@ -1397,15 +1391,15 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' DirectCast: only attach this handler to TextContainer instances, or it throws.
     ''' </summary>
     Private Sub setTextEditTarget(sender As Object, e As MouseButtonEventArgs)
-        Dim lblChild As InsertControls.TextContainer = DirectCast(sender, InsertControls.TextContainer)
-        FontEditorMain.targetContainer = lblChild
-        FontStyleEditorMain.targetContainer = lblChild
-        HighLighter.targetContainer = lblChild
-        ForePainter.targetContainer = lblChild
-        TextAligner.targetContainer = lblChild
-        containerManipulator.targetContainer = lblChild
-        BorderAdjuster.targetContainer = lblChild
-        borderFormat.targetContainer = lblChild
+        Dim textContainer As InsertControls.TextContainer = DirectCast(sender, InsertControls.TextContainer)
+        FontEditorMain.targetContainer = textContainer
+        FontStyleEditorMain.targetContainer = textContainer
+        HighLighter.targetContainer = textContainer
+        ForePainter.targetContainer = textContainer
+        TextAligner.targetContainer = textContainer
+        containerManipulator.targetContainer = textContainer
+        BorderAdjuster.targetContainer = textContainer
+        borderFormat.targetContainer = textContainer
     End Sub
 
 
@@ -1434,11 +1428,11 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' </summary>
     Private Sub loadBox(ByVal target As Boxes)
         'determine the target type
-        Dim myTotal = 0
+        Dim boxKind = 0
         Try
             Dim infoTarget As InformationBox = TryCast(target, InformationBox)
             If Not infoTarget Is Nothing Then
-                myTotal = 0
+                boxKind = 0
             End If
         Catch ex As Exception
 
@@ -1446,7 +1440,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         Try
             Dim qTarget As TrueOrFalseBackEnd = TryCast(target, TrueOrFalseBackEnd)
             If Not qTarget Is Nothing Then
-                myTotal = 1
+                boxKind = 1
             End If
         Catch ex As Exception
 
@@ -1454,7 +1448,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         Try
             Dim mcTarget As MultipleChoiceBackEnd = TryCast(target, MultipleChoiceBackEnd)
             If Not mcTarget Is Nothing Then
-                myTotal = 2
+                boxKind = 2
             End If
         Catch ex As Exception
 
@@ -1462,7 +1456,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         Try
             Dim mrTarget As MultipleResponseBackend = TryCast(target, MultipleResponseBackend)
             If Not mrTarget Is Nothing Then
-                myTotal = 3
+                boxKind = 3
             End If
         Catch ex As Exception
 
@@ -1470,26 +1464,26 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         Try
             Dim iaTarget As InputAnswerBackend = TryCast(target, InputAnswerBackend)
             If Not iaTarget Is Nothing Then
-                myTotal = 4
+                boxKind = 4
             End If
         Catch ex As Exception
 
         End Try
 
-        If myTotal = 0 Then
+        If boxKind = 0 Then
 
             loadInfoBox(flow.selected_box)
             enableInsert()
-        ElseIf myTotal = 1 Then
+        ElseIf boxKind = 1 Then
             loadTrueOrFalse(flow.selected_box)
             disableInsert()
-        ElseIf myTotal = 2 Then
+        ElseIf boxKind = 2 Then
             loadMultipleChoice(flow.selected_box)
             disableInsert()
-        ElseIf myTotal = 3 Then
+        ElseIf boxKind = 3 Then
             loadMultipleresponse(flow.selected_box)
             disableInsert()
-        ElseIf myTotal = 4 Then
+        ElseIf boxKind = 4 Then
             loadInputAnswer(flow.selected_box)
             disableInsert()
         End If
@@ -1503,11 +1497,11 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' of no known kind loads as an information box.
     ''' </summary>
     Private Sub loadCanvas(ByVal sender As Object, ByVal e As MouseEventArgs)
-        Dim myTotal = 0
+        Dim boxKind = 0
         Try
             Dim infoTarget As TinyBoxes.TinyInfo = TryCast(sender, TinyBoxes.TinyInfo)
             If Not infoTarget Is Nothing Then
-                myTotal = 0
+                boxKind = 0
             End If
         Catch ex As Exception
 
@@ -1515,7 +1509,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         Try
             Dim qTarget As TinyBoxes.tiny_true_or_false = TryCast(sender, TinyBoxes.tiny_true_or_false)
             If Not qTarget Is Nothing Then
-                myTotal = 1
+                boxKind = 1
             End If
         Catch ex As Exception
 
@@ -1524,7 +1518,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
             Dim mcTarget As TinyBoxes.tiny_multiple_choice = TryCast(sender, TinyBoxes.tiny_multiple_choice)
             If Not mcTarget Is Nothing Then
-                myTotal = 2
+                boxKind = 2
             End If
         Catch ex As Exception
 
@@ -1533,7 +1527,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
             Dim mrTarget As TinyBoxes.tiny_multiple_response = TryCast(sender, TinyBoxes.tiny_multiple_response)
             If Not mrTarget Is Nothing Then
-                myTotal = 3
+                boxKind = 3
             End If
         Catch ex As Exception
 
@@ -1543,7 +1537,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
             Dim iaTarget As TinyBoxes.tiny_input_answer = TryCast(sender, TinyBoxes.tiny_input_answer)
             If Not iaTarget Is Nothing Then
-                myTotal = 4
+                boxKind = 4
             End If
         Catch ex As Exception
 
@@ -1563,7 +1557,6 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         'saving complete
         'update the selectedBox
 
-        Dim tempTargetBox As TinyBoxes.TinyBox = TryCast(sender, TinyBoxes.TinyBox)
         Dim previousBox As TinyBoxes.TinyBox = flow.mySelectedPanel
         'return the default color of the previous selected_box
         If Not previousBox Is Nothing Then
@@ -1572,24 +1565,24 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         End If
         ' The sender must be a TinyBox; any other sender throws here, after the save has already
         ' happened.
-        tempTargetBox.Background = Brushes.DodgerBlue
-        flow.mySelectedPanel = tempTargetBox
-        tempTargetBox._selected = True
+        targetBox.Background = Brushes.DodgerBlue
+        flow.mySelectedPanel = targetBox
+        targetBox._selected = True
 
-        If myTotal = 0 Then
+        If boxKind = 0 Then
 
             loadInfoBox(flow.selected_box)
             enableInsert()
-        ElseIf myTotal = 1 Then
+        ElseIf boxKind = 1 Then
             loadTrueOrFalse(flow.selected_box)
             disableInsert()
-        ElseIf myTotal = 2 Then
+        ElseIf boxKind = 2 Then
             loadMultipleChoice(flow.selected_box)
             disableInsert()
-        ElseIf myTotal = 3 Then
+        ElseIf boxKind = 3 Then
             loadMultipleresponse(flow.selected_box)
             disableInsert()
-        ElseIf myTotal = 4 Then
+        ElseIf boxKind = 4 Then
             loadInputAnswer(flow.selected_box)
             disableInsert()
         End If
@@ -1605,17 +1598,16 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         ' The kind of the previous box decides how the canvas is saved. A question editor's value
         ' replaces its slot. An information box is replaced by a new object built from the canvas,
         ' so the stored object changes on every switch.
-        Dim prevBoxIndex As Boxes = (flow.selected_box)
         Dim infoB As InformationBox = TryCast(flow.selected_box, InformationBox)
         'save the box type of the prev box, if it differes from the current box, do not replace
-        Dim tfIndex As TrueOrFalseBackEnd = TryCast(flow.selected_box, TrueOrFalseBackEnd)
-        Dim mcIndex As MultipleChoiceBackEnd = TryCast(flow.selected_box, MultipleChoiceBackEnd)
-        Dim MrIndex As MultipleResponseBackend = TryCast(flow.selected_box, MultipleResponseBackend)
-        Dim IAIndex As InputAnswerBackend = TryCast(flow.selected_box, InputAnswerBackend)
+        Dim tfBox As TrueOrFalseBackEnd = TryCast(flow.selected_box, TrueOrFalseBackEnd)
+        Dim mcBox As MultipleChoiceBackEnd = TryCast(flow.selected_box, MultipleChoiceBackEnd)
+        Dim mrBox As MultipleResponseBackend = TryCast(flow.selected_box, MultipleResponseBackend)
+        Dim iaBox As InputAnswerBackend = TryCast(flow.selected_box, InputAnswerBackend)
 
 
         'find the numbers of control element in the main canvas and save it
-        If Not tfIndex Is Nothing Then
+        If Not tfBox Is Nothing Then
             For i = 0 To main_editor_canvas.Children.Count - 1
 
                 Dim elements As TrueOrFalse = TryCast(main_editor_canvas.Children(i), TrueOrFalse)
@@ -1623,7 +1615,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                     flow.saveTrueOrFalse(elements.TFvalue)
                 End If
             Next
-        ElseIf Not mcIndex Is Nothing Then
+        ElseIf Not mcBox Is Nothing Then
             For i = 0 To main_editor_canvas.Children.Count - 1
 
                 Dim elements As MultipleChoice = TryCast(main_editor_canvas.Children(i), MultipleChoice)
@@ -1631,7 +1623,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                     flow.saveMultipleChoice(elements.MCValue)
                 End If
             Next
-        ElseIf Not MrIndex Is Nothing Then
+        ElseIf Not mrBox Is Nothing Then
             For i = 0 To main_editor_canvas.Children.Count - 1
 
                 Dim elements As MultipleResponse = TryCast(main_editor_canvas.Children(i), MultipleResponse)
@@ -1640,7 +1632,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
                 End If
             Next
 
-        ElseIf Not IAIndex Is Nothing Then
+        ElseIf Not iaBox Is Nothing Then
             For i = 0 To main_editor_canvas.Children.Count - 1
 
                 Dim elements As InputAnswer = TryCast(main_editor_canvas.Children(i), InputAnswer)
@@ -1664,62 +1656,61 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' <summary>
     ''' A box of another kind leaves the canvas unchanged.
     ''' </summary>
-    Public Sub loadTrueOrFalse(ByVal targetIndex As Boxes)
+    Public Sub loadTrueOrFalse(ByVal targetBox As Boxes)
 
-        Dim tf As TrueOrFalseBackEnd = TryCast(targetIndex, TrueOrFalseBackEnd)
+        Dim tf As TrueOrFalseBackEnd = TryCast(targetBox, TrueOrFalseBackEnd)
         If tf IsNot Nothing Then
             'clear the screen of the main_editor_canvas
             main_editor_canvas.Children.Clear()
             Dim myTrueOrFalse As New TrueOrFalse
             myTrueOrFalse.parentwindow = Me
-            myTrueOrFalse.loadTF(DirectCast(targetIndex, TrueOrFalseBackEnd))
+            myTrueOrFalse.loadTF(tf)
             main_editor_canvas.Children.Add(myTrueOrFalse)
 
         End If
 
     End Sub
-    Public Sub loadMultipleChoice(ByVal targetIndex As Boxes)
+    Public Sub loadMultipleChoice(ByVal targetBox As Boxes)
 
-        Dim mc As MultipleChoiceBackEnd = TryCast(targetIndex, MultipleChoiceBackEnd)
+        Dim mc As MultipleChoiceBackEnd = TryCast(targetBox, MultipleChoiceBackEnd)
         If mc IsNot Nothing Then
             'clear the screen of the main_editor_canvas
             main_editor_canvas.Children.Clear()
             Dim myMultipleChoice As New MultipleChoice
             myMultipleChoice.parentwindow = Me
-            myMultipleChoice.loadMC(DirectCast(targetIndex, MultipleChoiceBackEnd))
+            myMultipleChoice.loadMC(mc)
             main_editor_canvas.Children.Add(myMultipleChoice)
 
         End If
 
     End Sub
 
-    Public Sub loadMultipleresponse(ByVal targetIndex As Boxes)
-        Dim mr As MultipleResponseBackend = TryCast(targetIndex, MultipleResponseBackend)
+    Public Sub loadMultipleresponse(ByVal targetBox As Boxes)
+        Dim mr As MultipleResponseBackend = TryCast(targetBox, MultipleResponseBackend)
         If mr IsNot Nothing Then
             'clear the screen of the main_editor_canvas
             main_editor_canvas.Children.Clear()
-            Dim myMT As New MultipleResponse
-            myMT.parentwindow = Me
-            myMT.loadMR(DirectCast(targetIndex, MultipleResponseBackend))
-            main_editor_canvas.Children.Add(myMT)
+            Dim myMultipleResponse As New MultipleResponse
+            myMultipleResponse.parentwindow = Me
+            myMultipleResponse.loadMR(mr)
+            main_editor_canvas.Children.Add(myMultipleResponse)
 
         End If
     End Sub
-    Public Sub loadInputAnswer(ByVal targetIndex As Boxes)
-        Dim ia As InputAnswerBackend = TryCast(targetIndex, InputAnswerBackend)
+    Public Sub loadInputAnswer(ByVal targetBox As Boxes)
+        Dim ia As InputAnswerBackend = TryCast(targetBox, InputAnswerBackend)
         If ia IsNot Nothing Then
             'clear the screen of the main_editor_canvas
             main_editor_canvas.Children.Clear()
-            Dim myMT As New InputAnswer
-            myMT.parentwindow = Me
-            myMT.loadIA(DirectCast(targetIndex, InputAnswerBackend))
-            main_editor_canvas.Children.Add(myMT)
+            Dim myInputAnswer As New InputAnswer
+            myInputAnswer.parentwindow = Me
+            myInputAnswer.loadIA(ia)
+            main_editor_canvas.Children.Add(myInputAnswer)
 
         End If
     End Sub
     ''' <summary>
-    ''' Both insert buttons turn off together while a question is shown. The names are crossed with
-    ''' their captions: insert_text is the Insert Image button.
+    ''' Both insert buttons turn off together while a question is shown.
     ''' </summary>
     Public Sub disableInsert()
         insert_text.IsEnabled = False
@@ -1731,18 +1722,18 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     End Sub
     ''' <summary>
     ''' Called from the idle timer thread, so the work is marshalled to the UI thread. If the
-    ''' selected thumbnail is not a TinyInfo, ITarget is Nothing and the swallowed exception means
+    ''' selected thumbnail is not a TinyInfo, infoTarget is Nothing and the swallowed exception means
     ''' no refresh happens. Open previews are refreshed after the thumbnail.
     ''' </summary>
     Public Sub updateTarget()
         Dispatcher.Invoke(Sub()
 
-                              Dim ITarget As TinyBoxes.TinyInfo = TryCast(flow.mySelectedPanel, TinyBoxes.TinyInfo)
+                              Dim infoTarget As TinyBoxes.TinyInfo = TryCast(flow.mySelectedPanel, TinyBoxes.TinyInfo)
                               Try
 
 
                                   Dim ibox As New InformationBox
-                                  ITarget.myShrinkChild.update(SaveInfoBoxProgress(ibox))
+                                  infoTarget.myShrinkChild.update(SaveInfoBoxProgress(ibox))
                                   updateMobile()
 
                               Catch ex As Exception
@@ -1870,7 +1861,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
         ' 337x503 matches the editor page size. Below 337 px width, span font sizes scale by
         ' innerWidth/337: at 300 px wide, a 16px span becomes 16*300/337, about 14.2px. Only sizes
         ' set inline on a span are read.
-        Dim myjs = "<!DOCTYPE html><html><head>
+        Dim page = "<!DOCTYPE html><html><head>
 <meta name=""viewport"" content=""width=device-width, initial-scale=1.0"">
 <style>
 * {
@@ -1944,21 +1935,21 @@ if (window.innerWidth < 337){
         Dim infoRead As New InformationBox
         ' The canvas is snapshotted into a fresh box, so the page shows current edits without
         ' touching AllBoxes.
-        myjs = myjs + newdiv.convert(SaveInfoBoxProgress(infoRead))
+        page = page + newdiv.convert(SaveInfoBoxProgress(infoRead))
         ' The call sits after the content so the spans exist when it runs.
-        myjs = myjs & "<script>
+        page = page & "<script>
 resizeAllText();
 
 </script>
 </body>
 </html>"
         Dim savedFolder = Path.Combine("Frontend", folderProcess)
-        WriteAllText(Path.Combine(savedFolder, "views/boxView.html"), myjs)
+        WriteAllText(Path.Combine(savedFolder, "views/boxView.html"), page)
 
 
     End Sub
     Private Sub createTotalView()
-        Dim myjs = "<!DOCTYPE html><html><head>
+        Dim page = "<!DOCTYPE html><html><head>
 <meta name=""viewport"" content=""width=device-width, initial-scale=1.0"">
 <style>
 * {
@@ -2041,18 +2032,18 @@ if (window.innerWidth < 337){
             Dim newInfo As InformationBox = TryCast(i, InformationBox)
 
             If Not newInfo Is Nothing Then
-                myjs = myjs + newdiv.convert(newInfo)
+                page = page + newdiv.convert(newInfo)
             End If
         Next
 
-        myjs = myjs & "<script>
+        page = page & "<script>
                     mobileView();
 
 </script>
 </body>
 </html>"
         Dim savedFolder = Path.Combine("Frontend", folderProcess)
-        WriteAllText(Path.Combine(savedFolder, "views/totalView.html"), myjs)
+        WriteAllText(Path.Combine(savedFolder, "views/totalView.html"), page)
     End Sub
 
     ''' <summary>
@@ -2063,11 +2054,11 @@ if (window.innerWidth < 337){
         saveSelectedBox()
         Dim savedFolder = Path.Combine("Backend", folderProcess)
         Dim strucPath = Path.Combine(savedFolder, "structure/Structure.xml")
-        Dim myjs = "<?xml version=""1.0"" encoding=""utf-16""?><Assessment></Assessment>"
+        Dim structureXml = "<?xml version=""1.0"" encoding=""utf-16""?><Assessment></Assessment>"
         Dim xmlTotal As XmlDocument = New XmlDocument()
-        xmlTotal.LoadXml(myjs)
+        xmlTotal.LoadXml(structureXml)
 
-        Dim totality As String = ""
+        Dim boxesXml As String = ""
         For Each i As Boxes In flow.AllBoxes
             Dim typeValidate = 0
             Try
@@ -2113,23 +2104,23 @@ if (window.innerWidth < 337){
             Dim newconverter As New XMLConverter
             If typeValidate = 0 Then
 
-                totality = totality + newconverter.convertInformationBoxToXML(i, False)
+                boxesXml = boxesXml + newconverter.convertInformationBoxToXML(i, False)
             ElseIf typeValidate = 1 Then
-                totality = totality + newconverter.convertTrueOrFalseToXML(i, False)
+                boxesXml = boxesXml + newconverter.convertTrueOrFalseToXML(i, False)
             ElseIf typeValidate = 2 Then
-                totality = totality + newconverter.convertMultipleChoiceToXML(i, False)
+                boxesXml = boxesXml + newconverter.convertMultipleChoiceToXML(i, False)
             ElseIf typeValidate = 3 Then
-                totality = totality + newconverter.convertMultipleResponseToXML(i, False)
+                boxesXml = boxesXml + newconverter.convertMultipleResponseToXML(i, False)
             ElseIf typeValidate = 4 Then
-                totality = totality + newconverter.convertInputAnswerToXML(i, False)
+                boxesXml = boxesXml + newconverter.convertInputAnswerToXML(i, False)
             End If
 
 
         Next
-        xmlTotal.DocumentElement.InnerXml = totality
-        myjs = xmlTotal.OuterXml
+        xmlTotal.DocumentElement.InnerXml = boxesXml
+        structureXml = xmlTotal.OuterXml
         ' Written in the UTF-16 that the declaration names, so XML readers take it.
-        WriteAllText(strucPath, myjs, System.Text.Encoding.Unicode)
+        WriteAllText(strucPath, structureXml, System.Text.Encoding.Unicode)
     End Sub
     ''' <summary>
     ''' True only for a DrawingBrush that has a drawing, such as the checker border; any other
