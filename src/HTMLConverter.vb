@@ -1027,14 +1027,14 @@ Public Class HTMLConverter
             ''' brush, solid colours included, give False, and callers then write a colour for it.
             ''' </summary>
             Public Function determineTransparent(ByVal targetbrush As Brush)
-                Dim str As Boolean = False
-                Dim PT As DrawingBrush = TryCast(targetbrush, DrawingBrush)
-                If PT IsNot Nothing Then
-                    If PT.Drawing IsNot Nothing Then
-                        str = True
+                Dim transparent As Boolean = False
+                Dim brush As DrawingBrush = TryCast(targetbrush, DrawingBrush)
+                If brush IsNot Nothing Then
+                    If brush.Drawing IsNot Nothing Then
+                        transparent = True
                     End If
                 End If
-                Return str
+                Return transparent
             End Function
 
             ''' <summary>
@@ -1096,19 +1096,19 @@ Public Class HTMLConverter
                     ' 600-wide box gives 25%. A box width or height of zero yields Infinity or NaN
                     ' in the style rather than an error, and an unset Canvas.Top or Canvas.Left
                     ' gives NaN.
-                    Dim tmpt0 As Double = ((tc.Width / target.width) * 100)
-                    Dim tmpt1 As Double = ((tc.Height / target.height) * 100)
-                    Dim tmpt2 As Double = ((Canvas.GetTop(tc) / target.height) * 100)
-                    Dim tmpt3 As Double = ((Canvas.GetLeft(tc) / target.width) * 100)
+                    Dim widthPercent As Double = ((tc.Width / target.width) * 100)
+                    Dim heightPercent As Double = ((tc.Height / target.height) * 100)
+                    Dim topPercent As Double = ((Canvas.GetTop(tc) / target.height) * 100)
+                    Dim leftPercent As Double = ((Canvas.GetLeft(tc) / target.width) * 100)
                     ' TextAlignment names Left, Center, Right and Justify match CSS text-align
                     ' keywords, which ignore case.
-                    Dim tmpt4 As String = tc.my_rtb_child.Document.TextAlignment.ToString
+                    Dim textAlign As String = tc.my_rtb_child.Document.TextAlignment.ToString
 
-                    styleforChild = styleforChild + "width:" + tmpt0.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
-                    styleforChild = styleforChild + "height:" + tmpt1.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
+                    styleforChild = styleforChild + "width:" + widthPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
+                    styleforChild = styleforChild + "height:" + heightPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
                     ' Text containers are moved up by 1.5 percentage points, and image containers
                     ' are not.
-                    styleforChild = styleforChild + "position:absolute;top:" + (tmpt2 - 1.5).ToString(Globalization.CultureInfo.InvariantCulture) + "%;left:" + tmpt3.ToString(Globalization.CultureInfo.InvariantCulture) + "%;z-index:" + tc.zIndex.ToString + ";"
+                    styleforChild = styleforChild + "position:absolute;top:" + (topPercent - 1.5).ToString(Globalization.CultureInfo.InvariantCulture) + "%;left:" + leftPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;z-index:" + tc.zIndex.ToString + ";"
                     If determineTransparent(tc.BorderBrush) = False Then
                         Dim tmps = ColorStringToHTMLValue(tempConvert.ConvertToString(tc.BorderBrush))
                         styleforChild = styleforChild + "border-color:" + tmps + ";"
@@ -1132,7 +1132,7 @@ Public Class HTMLConverter
                     '範囲外文字列をハイドする設定
                     styleforChild = styleforChild + "overflow: hidden;"
                     '文字の折り合い設定
-                    Dim pre As String = "<pre style=" + """" + "padding-left:2px;word-wrap: break-word;text-align:" + tmpt4 + ";white-space:pre-line; " + styleforChild + """" + ">"
+                    Dim pre As String = "<pre style=" + """" + "padding-left:2px;word-wrap: break-word;text-align:" + textAlign + ";white-space:pre-line; " + styleforChild + """" + ">"
                     ' RTF_To_HTML_2 needs both "\fonttbl" and "\viewkind" in the text it is given.
                     pre = pre + rtfchecker.convert(tc.my_rtb_child.getRtf)
                     pre = pre + "</pre>"
@@ -1143,12 +1143,12 @@ Public Class HTMLConverter
                 ' above text.
                 For Each imgc As InsertControls.ImageContainer In target.ImageContents
                     Dim styleforChild As String = ""
-                    Dim tmpt0 As Double = ((imgc.Width / target.width) * 100)
-                    Dim tmpt1 As Double = ((imgc.Height / target.height) * 100)
-                    Dim tmpt2 As Double = ((Canvas.GetTop(imgc) / target.height) * 100)
-                    Dim tmpt3 As Double = ((Canvas.GetLeft(imgc) / target.width) * 100)
-                    styleforChild = styleforChild + "width:" + tmpt0.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
-                    styleforChild = styleforChild + "height:" + tmpt1.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
+                    Dim widthPercent As Double = ((imgc.Width / target.width) * 100)
+                    Dim heightPercent As Double = ((imgc.Height / target.height) * 100)
+                    Dim topPercent As Double = ((Canvas.GetTop(imgc) / target.height) * 100)
+                    Dim leftPercent As Double = ((Canvas.GetLeft(imgc) / target.width) * 100)
+                    styleforChild = styleforChild + "width:" + widthPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
+                    styleforChild = styleforChild + "height:" + heightPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;"
                     If determineTransparent(imgc.BorderBrush) = False Then
                         Dim tmps = ColorStringToHTMLValue(tempConvert.ConvertToString(imgc.BorderBrush))
                         styleforChild = styleforChild + "border-color:" + tmps + ";"
@@ -1166,7 +1166,7 @@ Public Class HTMLConverter
                     styleforChild = styleforChild + "border-top-right-radius:" + radiusBalance(imgc.CornerRadius.TopRight)
                     styleforChild = styleforChild + "border-bottom-left-radius:" + radiusBalance(imgc.CornerRadius.BottomLeft)
                     styleforChild = styleforChild + "border-bottom-right-radius:" + radiusBalance(imgc.CornerRadius.BottomRight)
-                    styleforChild = styleforChild + "position:absolute;top:" + tmpt2.ToString(Globalization.CultureInfo.InvariantCulture) + "%;left:" + tmpt3.ToString(Globalization.CultureInfo.InvariantCulture) + "%;z-index:" + imgc.zIndex.ToString + ";"
+                    styleforChild = styleforChild + "position:absolute;top:" + topPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;left:" + leftPercent.ToString(Globalization.CultureInfo.InvariantCulture) + "%;z-index:" + imgc.zIndex.ToString + ";"
 
                     ' Every image container's background must be an ImageBrush. Otherwise tImgb is
                     ' Nothing and reading ImageSource throws.

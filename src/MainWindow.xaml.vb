@@ -110,8 +110,6 @@ Partial Public Class MainForm
             myBrush.TileMode = TileMode.Tile
 
             Dim bc As New BrushConverter
-            Dim myQuestion As New InsertControls.TextContainer
-            Dim myCM As ContextMenu = TryCast(Me.FindResource("TextContainerMenuStrip"), ContextMenu)
 
 
             If type = 1 Then
@@ -1116,7 +1114,7 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
     ''' </summary>
     Public Sub copyBox(sender As MenuItem, e As RoutedEventArgs)
         Dim targetBox As TinyBoxes.TinyBox = flow.mySelectedPanel
-        Dim xmlStuff As New XMLConverter
+        Dim myConverter As New XMLConverter
         Dim boxKind = 0
         Try
             Dim info As TinyBoxes.TinyInfo = TryCast(targetBox, TinyBoxes.TinyInfo)
@@ -1168,19 +1166,19 @@ targetTextContainer.my_rtb_child.Document.TextAlignment
 
             ' The XML goes on the clipboard under "Box"; pasteBox reads its BoxType element to
             ' pick a parser.
-            Dim temp = xmlStuff.convertInformationBoxToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
+            Dim temp = myConverter.convertInformationBoxToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
         ElseIf boxKind = 1 Then
-            Dim temp = xmlStuff.convertTrueOrFalseToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
+            Dim temp = myConverter.convertTrueOrFalseToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
         ElseIf boxKind = 2 Then
-            Dim temp = xmlStuff.convertMultipleChoiceToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
+            Dim temp = myConverter.convertMultipleChoiceToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
         ElseIf boxKind = 3 Then
-            Dim temp = xmlStuff.convertMultipleResponseToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
+            Dim temp = myConverter.convertMultipleResponseToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
         ElseIf boxKind = 4 Then
-            Dim temp = xmlStuff.convertInputAnswerToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
+            Dim temp = myConverter.convertInputAnswerToXML(flow.AllBoxes(flow.Children.IndexOf(targetBox)), True)
             System.Windows.Clipboard.SetData("Box", temp)
 
         End If
